@@ -1,0 +1,556 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Windows.Forms;
+using System.Data.SQLite;
+
+namespace LM3ed
+{
+    public partial class Form1 : Form
+    {
+        /// <summary>
+        /// Indexed by a one- or two-byte code read as a big-endian number; only codes below 2226
+        /// are looked up as two-byte entries.
+        /// </summary>
+        private string[] jtabchr = new string[2226]; //All characters 
+        private string[] etabchr = new string[2226]; //All eng characters
+        /// <summary>
+        /// getOld runs before InitializeComponent, so the whole dump of old.sfc into the database
+        /// finishes before any window exists.
+        /// </summary>
+        public Form1()
+        {
+            getOld();
+            InitializeComponent();
+        }
+
+        /// <summary>
+        /// Throws FormatException on a non-hex string such as a table line with no key before '='.
+        /// </summary>
+        int HexToDec(string hex)
+        {
+            return Int32.Parse(hex, System.Globalization.NumberStyles.HexNumber);
+        }
+
+        /// <summary>
+        /// Formats as at least two uppercase hex digits, e.g. 10 gives "0A" and 300 gives "12C".
+        /// </summary>
+        string DecToHex(int dec)
+        {
+            return String.Format("{0:x2}", Convert.ToUInt32(dec.ToString())).ToUpper();
+        }
+
+        /// <summary>
+        /// Each line of jap.tbl is "HEX=text"; a key of 2226 or more throws IndexOutOfRange, and a
+        /// line without '=' throws on found[1].
+        /// </summary>
+        void LoadJtable()
+        {
+            StreamReader sr = new StreamReader("jap.tbl");
+            while (!sr.EndOfStream)
+            {
+                string[] found = sr.ReadLine().Split('=');
+                jtabchr[HexToDec(found[0])] = found[1].Trim();
+            }
+            sr.Close();
+        }
+
+        /// <summary>
+        /// Codes 0 to 256 first get a "[XX]" placeholder so bytes missing from eng.tbl still show
+        /// up; eng.tbl lines then overwrite them.
+        /// </summary>
+        void LoadEtable()
+        {
+            for (int i = 0; i < 257; i++)
+            {
+                etabchr[i] = "[" + DecToHex(i) + "]";
+            }
+            StreamReader sr2 = new StreamReader("eng.tbl");
+            while (!sr2.EndOfStream)
+            {
+                string[] found = sr2.ReadLine().Split('=');
+                etabchr[HexToDec(found[0])] = found[1].Trim();
+            }
+            sr2.Close();
+
+        }
+
+        /// <summary>
+        /// A zero byte does not end a segment when the byte before it is 1 to 8 (a two-byte code's
+        /// lead byte) or an FF control sits one or two bytes back.
+        /// </summary>
+        bool specialChk(int num, byte[] theData)
+        {
+            if (chkKanji(Int32.Parse(theData[num - 1].ToString())))
+            {
+                return true;
+            }
+            if (ctrl(num, theData))
+            {
+                return true;
+            }
+            return false;
+        }
+
+        /// <summary>
+        /// Updates the row whose start and end match exactly, and inserts a new row only when no
+        /// row was changed.
+        /// </summary>
+        void UpdateJap(int start, int end, string text, SQLiteConnection cn)
+        {
+            SQLiteCommand com0 = new SQLiteCommand("UPDATE `trans` SET `text`=@text, `update`=@update WHERE `start`=@start AND end=@end", cn);
+            com0.Parameters.Add("@start", DbType.Int32).Value = start;
+            com0.Parameters.Add("@end", DbType.Int32).Value = end;
+            com0.Parameters.Add("@text", DbType.String).Value = text;
+            com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+            int update = com0.ExecuteNonQuery();
+
+            if (update == 0)
+            {
+                com0 = new SQLiteCommand("INSERT INTO `trans`(`text`,`start`,`end`,`update`) values(@text,@start,@end,@update)", cn);
+                com0.Parameters.Add("@start", DbType.Int32).Value = start;
+                com0.Parameters.Add("@end", DbType.Int32).Value = end;
+                com0.Parameters.Add("@text", DbType.String).Value = text;
+                com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+                com0.ExecuteNonQuery();
+            }
+        }
+
+        void UpdateHex(int start, int end, string hex, SQLiteConnection cn)
+        {
+            SQLiteCommand com0 = new SQLiteCommand("UPDATE `trans` SET `hex`=@hex, `update`=@update WHERE `start`=@start AND end=@end", cn);
+            com0.Parameters.Add("@start", DbType.Int32).Value = start;
+            com0.Parameters.Add("@end", DbType.Int32).Value = end;
+            com0.Parameters.Add("@hex", DbType.String).Value = hex;
+            com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+            int update = com0.ExecuteNonQuery();
+
+            if (update == 0)
+            {
+                com0 = new SQLiteCommand("INSERT INTO `trans`(`hex`,`start`,`end`,`update`) values(@hex,@start,@end,@update)", cn);
+                com0.Parameters.Add("@start", DbType.Int32).Value = start;
+                com0.Parameters.Add("@end", DbType.Int32).Value = end;
+                com0.Parameters.Add("@hex", DbType.String).Value = hex;
+                com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+                com0.ExecuteNonQuery();
+            }
+        }
+
+        void UpdateOldText(int start, int end, string text, SQLiteConnection cn)
+        {
+            SQLiteCommand com0 = new SQLiteCommand("UPDATE `trans` SET `oldtext`=@text, `update`=@update WHERE `start`=@start AND end=@end", cn);
+            com0.Parameters.Add("@start", DbType.Int32).Value = start;
+            com0.Parameters.Add("@end", DbType.Int32).Value = end;
+            com0.Parameters.Add("@text", DbType.String).Value = text;
+            com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+            int update = com0.ExecuteNonQuery();
+
+            if (update == 0)
+            {
+                com0 = new SQLiteCommand("INSERT INTO `trans`(`text`,`start`,`end`,`update`) values(@text,@start,@end,@update)", cn);
+                com0.Parameters.Add("@start", DbType.Int32).Value = start;
+                com0.Parameters.Add("@end", DbType.Int32).Value = end;
+                com0.Parameters.Add("@text", DbType.String).Value = text;
+                com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+                com0.ExecuteNonQuery();
+            }
+        }
+
+        void UpdateOldHex(int start, int end, string hex, SQLiteConnection cn)
+        {
+            SQLiteCommand com0 = new SQLiteCommand("UPDATE `trans` SET `oldhex`=@hex, `update`=@update WHERE `start`=@start AND end=@end", cn);
+            com0.Parameters.Add("@start", DbType.Int32).Value = start;
+            com0.Parameters.Add("@end", DbType.Int32).Value = end;
+            com0.Parameters.Add("@hex", DbType.String).Value = hex;
+            com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+            int update = com0.ExecuteNonQuery();
+
+            if (update == 0)
+            {
+                com0 = new SQLiteCommand("INSERT INTO `trans`(`oldhex`,`start`,`end`,`update`) values(@hex,@start,@end,@update)", cn);
+                com0.Parameters.Add("@start", DbType.Int32).Value = start;
+                com0.Parameters.Add("@end", DbType.Int32).Value = end;
+                com0.Parameters.Add("@hex", DbType.String).Value = hex;
+                com0.Parameters.Add("@update", DbType.DateTime).Value = DateTime.Now;
+                com0.ExecuteNonQuery();
+            }
+        }
+
+        /// <summary>
+        /// Splits Original.sfc at zero bytes from offset 5000 on; each segment runs from the byte
+        /// after the previous break up to, not including, the zero.
+        /// </summary>
+        void starter()
+        {
+            LoadJtable();
+            byte[] theData = File.ReadAllBytes("Original.sfc");
+
+            int start = 5000;
+            int end = 101;
+            SQLiteConnection cn = new SQLiteConnection("data source=" + Application.StartupPath + "\\LM3.db");
+            cn.Open();
+
+            for (int counter1 = 5000; counter1 < theData.Length; counter1++)
+            {
+                if (theData[counter1] == 00)
+                {
+                    bool skip = specialChk(counter1, theData);
+                    if (!skip)
+                    {
+                        end = counter1;
+
+                        string s = getText(start, end, theData);
+
+                        // Parse Japanese table
+                        if (s.Trim().Length > 0)
+                        {
+                            UpdateJap(start, end, s, cn);
+                        }
+
+                        // The next segment starts after the terminator even when this one was
+                        // empty and not stored.
+                        start = counter1 + 1;
+                    }
+
+
+                }
+            }
+            cn.Close();
+
+        }
+
+        /// <summary>
+        /// Reads every start/end pair into a list first, because the reader must be closed before
+        /// the same connection runs the updates.
+        /// </summary>
+        void dbCheck()
+        {
+            LoadJtable();
+            byte[] theData = File.ReadAllBytes("Original.sfc");
+            List<int[]> end = new List<int[]> ();
+            int start = 5000;
+            int end2 = 101;
+            SQLiteConnection cn = new SQLiteConnection("data source=" + Application.StartupPath + "\\LM3.db");
+            cn.Open();
+
+            SQLiteCommand com = new SQLiteCommand("SELECT `start`, `end` from `trans`", cn);
+            com.Parameters.Add("@start", DbType.Int32).Value = start;
+            com.Parameters.Add("@end", DbType.Int32).Value = end2;
+
+            SQLiteDataReader sdr0 = com.ExecuteReader();
+
+            while (sdr0.Read())
+            {
+                int[] pos = new int[] { sdr0.GetInt32(0), sdr0.GetInt32(1) };
+                end.Add(pos);
+            }
+            sdr0.Close();
+
+            foreach (int[] set in end)
+            {
+                // getText is called without the hex flag here, so the hex column gets the decoded
+                // text.
+                UpdateHex(set[0], set[1], getText(set[0], set[1], theData), cn);
+            }
+
+            cn.Close();
+
+
+        }
+
+        /// <summary>
+        /// Decodes the same stored ranges from old.sfc with the English table and stores hex and
+        /// text in the old columns.
+        /// </summary>
+        void getOld()
+        {
+            LoadEtable();
+
+            byte[] theData = File.ReadAllBytes("old.sfc");
+            List<int[]> end = new List<int[]>();
+            int start = 5000;
+            int end2 = 101;
+            SQLiteConnection cn = new SQLiteConnection("data source=" + Application.StartupPath + "\\LM3.db");
+            cn.Open();
+
+            SQLiteCommand com = new SQLiteCommand("SELECT `start`, `end` from `trans`", cn);
+            com.Parameters.Add("@start", DbType.Int32).Value = start;
+            com.Parameters.Add("@end", DbType.Int32).Value = end2;
+
+            SQLiteDataReader sdr0 = com.ExecuteReader();
+
+            while (sdr0.Read())
+            {
+                int[] pos = new int[] { sdr0.GetInt32(0), sdr0.GetInt32(1) };
+                end.Add(pos);
+            }
+            sdr0.Close();
+
+            foreach (int[] set in end)
+            {
+                string[] find = getOldText(set[0], set[1], theData);
+                UpdateOldHex(set[0], set[1], find[0], cn);
+                UpdateOldText(set[0], set[1], find[1], cn);
+            }
+
+            cn.Close();
+
+
+        }
+
+        /// <summary>
+        /// Expands a two-byte dictionary code 0A xx or 0B xx. The pointer table is at 0x24200, with
+        /// 0B using the half at +0x200, and each entry is two bytes. For example, 0B 03 reads the
+        /// pointer at 0x24200+0x200+6. Its low byte plus (high byte minus 0xC5)*0x100 is added to
+        /// 0x24600.
+        /// </summary>
+        string getDTE(byte[] theData, string hex2parse)
+        {
+            int start = 0x24200;
+            int end = 0x24600;
+            int num = HexToDec(hex2parse.Substring(0, 2));
+            int num2 = (HexToDec(hex2parse.Substring(2, 2)) * 2);
+            if (num == 10)
+            {
+                num = 0;
+            }
+            else if (num == 11)
+            {
+                num = 0x200;
+            }
+            num2 = ((start + num) + num2);
+            num = num2 + 1;
+            int num3 = theData[num2];
+            int num4 = theData[num];
+            num4 -= 0xc5;
+            num2 = ((end + num3) + (num4 * 0x100));
+            bool end2 = true;
+            string str = "";
+            int num5 = 0;
+            while (end2)
+            {
+                int num6 = theData[num2 + num5];
+                int num7 = theData[(num2 + num5) + 1];
+                int num8 = theData[(num2 + num5) + 2];
+                // The dictionary entry ends at byte 20 (0x14), not at zero.
+                if (num6 == 20)
+                {
+                    end2 = false;
+                }
+                else if (num6 == 144)
+                {
+                    str = str + "\r\n";
+                }
+                else if (num6 == 0x20)
+                {
+                    str = str + " ";
+                }
+                else if (num6 == 255)
+                {
+                    // FF is followed by two argument bytes, which are kept as raw hex.
+                    str = str + "<[FF][" + DecToHex(num7) + "][" + DecToHex(num8) + "]>";
+                    num5 += 2;
+                }
+                else
+                {
+                    str = str + etabchr[num6];
+                }
+
+                num5++;
+            }
+            return str;
+        }
+
+        /// <summary>
+        /// Returns [0] as a bracketed hex listing and [1] as readable text.
+        /// </summary>
+        string[] getOldText(int start, int end, byte[] theData)
+        {
+            string[] ret = new string[2];
+            string str = "";
+            string str2 = "";
+            for (int i = start; i < end; i++)
+            {
+
+                // Packs four bytes into one value to match the fixed sequence 32 07 03 10; it
+                // reads up to three bytes past end.
+                if (HexToDec(String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 3])).ToUpper()) == 0x32070310)
+                {
+                    str += "<32070310>";
+                    str2 += "<[32][07][03][10]>";
+                    i += 3;
+                }
+                else
+                {
+                    if (theData[i] == 0x90)
+                    {
+                        str += "\r\n";
+                        str2 += "[90]";
+                    }
+                    else if (theData[i] == 0x20)
+                    {
+                        str += " ";
+                        str2 += "[20]";
+                    }
+                    else if (theData[i] == 0xff)
+                    {
+                        str2 = str2 + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
+                        str = str + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
+                        i += 2;
+                    }
+                    else if (theData[i] == 10 || theData[i] == 11)
+                    {
+                        // A dictionary code uses two bytes: the hex column keeps them raw and the
+                        // text column gets the expanded entry.
+                        str += getDTE(theData, DecToHex(theData[i]) + DecToHex(theData[i + 1]));
+                        str2 = str2 + "<[" + DecToHex(theData[i]) + "][" + DecToHex(theData[i + 1]) + "]>";
+                        i += 1;
+                    }
+                    else
+                    {
+                        str += etabchr[theData[i]];
+                        str2 += "[" + String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + "]";
+                    }
+                }
+            }
+            ret[0] = str2;
+            ret[1] = str;
+            return ret;
+        }
+
+        string getText(int start, int end, byte[] theData)
+        {
+            return getText(start, end, theData, false);
+
+        }
+
+        /// <summary>
+        /// A lead byte of 1 to 8 joined with the next byte gives a two-byte code below 2226
+        /// (0x08B2), so 08 followed by B2 or more falls through to the single-byte cases.
+        /// </summary>
+        string getText(int start, int end, byte[] theData, bool hex)
+        {
+            string str = "";
+            string str2 = "";
+            bool flag = false;
+            bool flag2 = false;
+            for (int i = start; i < end; i++)
+            {
+                int num = HexToDec(String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper());
+                if (chkKanji(theData[i]) && num < 2226)
+                {
+                    str2 = str2 + "[" + String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + "]";
+                    str += jtabchr[num];
+                    i++;
+                }
+                else if (theData[i] == 0x90)
+                {
+                    str += "\r\n";
+                    str2 += "[90]";
+                }
+                else if (theData[i] == 0x20)
+                {
+                    str += " ";
+                    str2 += "[20]";
+                }
+                else if (theData[i] == 0x08)
+                {
+                    // 0x08 on its own prints as a space.
+                    str += " ";
+                    str2 += "[08]";
+                }
+                else if (HexToDec(String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 3])).ToUpper()) == 0x32070310)
+                {
+                    str += "<32070310>";
+                    str2 += "<[32][07][03][10]>";
+                    i += 3;
+                }
+                else if (theData[i] == 0xff)
+                {
+                    str = str + "<FF" + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + ">";
+                    str2 = str2 + "<[FF][" + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + "][" + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + "]>";
+                    i += 2;
+                }
+                else
+                {
+                    // A single byte indexes the Japanese table directly, and unlisted codes add
+                    // nothing.
+                    str += jtabchr[theData[i]];
+                    str2 = str2 + "[" + String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + "]";
+                }
+
+
+                // These checks run after i may have moved past a multi-byte code, so they look at
+                // the last byte used rather than the first.
+                if (theData[i] == 0x92)
+                {
+                    flag = true;
+                }
+                if (theData[i] == 0x93)
+                {
+                    flag2 = true;
+                }
+            }
+            // Text is blanked unless the segment holds both 0x92 and 0x93, so starter stores only
+            // segments with both.
+            if (!(flag && flag2))
+            {
+                str = "";
+            }
+
+
+            if (hex)
+            {
+                return str2;
+            }
+            return str;
+        }
+
+        /// <summary>
+        /// Looks one and two bytes back, so num must be at least 2.
+        /// </summary>
+        bool ctrl(int num, byte[] theData)
+        {
+            if (theData[num - 1] == 0xff)
+            {
+                return true;
+            }
+            else if (theData[num - 2] == 0xff)
+            {
+                return true;
+            }
+
+            return false;
+        }
+
+        /// <summary>
+        /// True only for values 1 to 8, the lead bytes of two-byte codes.
+        /// </summary>
+        bool chkKanji(int num)
+        {
+            if (!(num <= 0))
+            {
+                if (!(num >= 9))
+                {
+                    return true;
+                }
+            }
+            return false;
+        }
+
+        private void button1_Click(object sender, EventArgs e)
+        {
+
+        }
+
+        /// <summary>
+        /// Closes the form as soon as it is shown, so the program ends right after the getOld dump
+        /// and the button is never used.
+        /// </summary>
+        private void Form1_Shown(object sender, EventArgs e)
+        {
+            this.Close();
+        }
+    }
+}
