@@ -16,11 +16,13 @@ namespace LM3ed
         private string[] jtabchr = new string[2226]; //All characters 
         private string[] etabchr = new string[2226]; //All eng characters
         /// <summary>
-        /// getOld runs before InitializeComponent, so the whole dump of old.sfc into the database
-        /// finishes before any window exists.
+        /// starter, dbCheck and getOld run before InitializeComponent, so the whole dump into the
+        /// database finishes before any window exists.
         /// </summary>
         public Form1()
         {
+            starter();
+            dbCheck();
             getOld();
             InitializeComponent();
         }
@@ -190,6 +192,7 @@ namespace LM3ed
             int end = 101;
             SQLiteConnection cn = new SQLiteConnection("data source=" + Application.StartupPath + "\\LM3.db");
             cn.Open();
+            new SQLiteCommand("CREATE TABLE IF NOT EXISTS `trans` (`start` INTEGER, `end` INTEGER, `text` TEXT, `hex` TEXT, `oldhex` TEXT, `oldtext` TEXT, `update` DATETIME)", cn).ExecuteNonQuery();
 
             for (int counter1 = 5000; counter1 < theData.Length; counter1++)
             {
@@ -249,9 +252,7 @@ namespace LM3ed
 
             foreach (int[] set in end)
             {
-                // getText is called without the hex flag here, so the hex column gets the decoded
-                // text.
-                UpdateHex(set[0], set[1], getText(set[0], set[1], theData), cn);
+                UpdateHex(set[0], set[1], getText(set[0], set[1], theData, true), cn);
             }
 
             cn.Close();
