@@ -5,14 +5,14 @@ Public Class Dictionary
     Private Sub Dictionary_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' The special panel stays up while the Script window is still visible.
         If Script.Visible = False Then
-            MDIVC.SpecialPanel.Visible = False
+            MDIMain.SpecialPanel.Visible = False
         End If
 
         Script.InsertBut.Enabled = False
         Me.InsBut.Enabled = False
     End Sub
 
-    Private Sub Dictionary_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus
+    Private Sub Dictionary_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus, Me.Activated, DictList.GotFocus
         ' Inserting needs an open Script window to take the word.
         If Script.Visible = True Then
             Script.InsertBut.Enabled = True
@@ -109,6 +109,10 @@ Public Class Dictionary
     End Sub
 
 
+    Private Sub InsBut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles InsBut.Click
+        Script.InsertWord()
+    End Sub
+
     Private Sub HexBut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HexBut.Click
         Dim i As Integer
         Dim value As String = ""
@@ -191,10 +195,10 @@ Public Class Dictionary
     End Sub
 
     Private Sub ListBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBut.Click
-        If MDIVC.SpecialPanel.Visible = True Then
-            MDIVC.SpecialPanel.Visible = False
+        If MDIMain.SpecialPanel.Visible = True Then
+            MDIMain.SpecialPanel.Visible = False
         Else
-            MDIVC.SpecialPanel.Visible = True
+            MDIMain.SpecialPanel.Visible = True
         End If
     End Sub
 End Class

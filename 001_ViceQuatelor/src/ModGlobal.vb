@@ -892,7 +892,7 @@ APG36:
         grafont.SpaceSize = 4
         grafont.LeftPadding = 5
         grafont.RightPadding = 5
-        grafont.Background = Color.Transparent
+        grafont.Background = If(Dictionary.CheckBox1.Checked, Color.White, Color.Transparent)
         grafont.FirstLetter = " "c
         grafont.RenderSize = 1
 

@@ -191,6 +191,26 @@ Finish:
         BWriter.Close()
     End Sub
 
+    ''' <summary>
+    ''' Reads back the three lists SaveScriptNames writes, one line per script.
+    ''' </summary>
+    Public Sub LoadScriptNames()
+        Dim ListFile As String = Application.StartupPath & "\scriptlist.lcd"
+        Dim LocationFile As String = Application.StartupPath & "\locationlist.lcd"
+        Dim BlockFile As String = Application.StartupPath & "\blocklist.lcd"
+
+        Dim Names() As String = IO.File.ReadAllLines(ListFile)
+        Dim Locations() As String = IO.File.ReadAllLines(LocationFile)
+        Dim Blocks() As String = IO.File.ReadAllLines(BlockFile)
+
+        RealLineNumber = Names.Length
+        For I As Integer = 0 To (RealLineNumber - 1)
+            ScriptListNames(I) = Names(I)
+            ScriptLocations(I) = Locations(I)
+            BlockNumbers(I) = Blocks(I)
+        Next
+    End Sub
+
     Public Sub LoadScriptBlocks(ByVal listbox As ListBox)
 
         Dim Index As Integer = listbox.SelectedIndex

@@ -90,15 +90,34 @@ skip:
 skip:
     End Function
 
-    Public ReadOnly Property CellsAcross() As Integer
+    ''' <summary>
+    ''' The colour is the text's: each letter is recoloured with it.
+    ''' </summary>
+    Public Sub New(ByVal FontImage As Bitmap, ByVal TextColor As Color)
+        grfFont = FontImage
+        Foreground = TextColor
+        Recolor = True
+    End Sub
+
+    Public Property CellsAcross() As Integer
         Get
             CellsAcross = grfCell.Width
         End Get
+        Set(ByVal value As Integer)
+            grfCell.Width = value
+        End Set
     End Property
-    Public ReadOnly Property CellsDown() As Integer
+    ''' <summary>
+    ''' Also sets ScanLines so that returnTrim samples every row of a cell.
+    ''' </summary>
+    Public Property CellsDown() As Integer
         Get
             CellsDown = grfCell.Height
         End Get
+        Set(ByVal value As Integer)
+            grfCell.Height = value
+            ScanLines = grfFont.Height \ value - 1
+        End Set
     End Property
     Public Function getCell(ByVal cellNumber As Integer) As Bitmap
         ' grfCell holds the cell count, not pixels: a 256x128 sheet with 16x8 cells gives 16x16

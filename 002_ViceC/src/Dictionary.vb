@@ -11,7 +11,7 @@ Public Class Dictionary
         Me.InsBut.Enabled = False
     End Sub
 
-    Private Sub Dictionary_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus
+    Private Sub Dictionary_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus, Me.Activated, DictList.GotFocus
         ' Inserting only has a target while the Script window is shown.
         If Script.Visible = True Then
             Script.InsertBut.Enabled = True
@@ -108,6 +108,10 @@ Public Class Dictionary
         ' KeyPress fires before the typed character reaches Text, so this copy is one keystroke
         ' behind.
         BigArrayMod(DictList.SelectedIndex) = DictBox.Text
+    End Sub
+
+    Private Sub InsBut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles InsBut.Click
+        Script.InsertWord()
     End Sub
 
     Private Sub HexBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HexBut.Click

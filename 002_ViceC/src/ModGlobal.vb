@@ -950,15 +950,15 @@ Module ModGlobal
 
     ''' <summary>
     ''' Draws up to five rows with the bitmap font through Script.loadnewImage. The font sheet is
-    ''' loaded from data\font.png, relative to the working directory rather than the startup folder,
+    ''' loaded from Data/font.png, relative to the working directory rather than the startup folder,
     ''' on every call.
     ''' </summary>
     Sub RenderText(ByVal theform As Form, ByVal string1 As String, ByVal string2 As String, ByVal string3 As String, ByVal string4 As String, ByVal string5 As String, ByVal thepicturebox As PictureBox)
         Dim myFont As cGraphicFont
         Dim rBitmap As Bitmap
-        If File.Exists("data\font.png") Then
+        If File.Exists("Data/font.png") Then
             Try
-                rBitmap = New Bitmap("data\font.png")
+                rBitmap = New Bitmap("Data/font.png")
             Catch
                 MsgBox("Not a valid bitmap")
                 Exit Sub
@@ -985,7 +985,7 @@ Module ModGlobal
         myFont.SpaceSize = 4
         myFont.LeftPadding = 5
         myFont.RightPadding = 5
-        myFont.Background = Color.Transparent
+        myFont.Background = If(Dictionary.CheckBox1.Checked, Color.White, Color.Transparent)
         myFont.FirstLetter = " "c
         myFont.RenderSize = 1
 

@@ -218,6 +218,19 @@ Module ModIO
         fbTextDICT.Close()
         'end processing of saving script name lists
     End Sub
+    Public Sub LoadScriptNames()
+        Dim b As Integer
+        ' The three lists SaveScriptNames writes, read back line for line.
+        Dim tbDict() As String = System.IO.File.ReadAllLines("Data\scriptlist.lcd")
+        Dim tlDict() As String = System.IO.File.ReadAllLines("Data\locationlist.lcd")
+        Dim blDict() As String = System.IO.File.ReadAllLines("Data\blocklist.lcd")
+        RealLineNumber = tbDict.Length
+        For b = 0 To RealLineNumber - 1
+            ScriptListNames(b) = tbDict(b)
+            ScriptLocations(b) = tlDict(b)
+            BlockNumbers(b) = blDict(b)
+        Next
+    End Sub
     Public Sub LoadScriptBlocks(ByVal listbox As System.Windows.Forms.ListBox)
         ' A list item must be selected, because SelectedIndex is -1 otherwise and the lookup below
         ' fails.
