@@ -103,7 +103,7 @@ Finish:
                 BigAAdder(Y) = BigAAdder(Y - 1) + BigALength(Y - 1) + 1
 
                 'Bank Adjustment
-                If BigAAdder(Y) > 256 Then
+                If BigAAdder(Y) >= 256 Then
                     BigAAdder(Y) -= 256
                     BigABanks(Y) = BigABanks(Y - 1) + 1
                 Else : BigABanks(Y) = BigABanks(Y - 1)

@@ -131,7 +131,7 @@ Module ModIO
                 ' its 0x14 terminator. For example, entry 0 of 5 characters puts entry 1 at offset
                 ' 6 in bank C5; offset 250 plus length 10 gives 261, stored as 5 in the next bank.
                 BigAAdder(b) = BigAAdder(b - 1) + BigALength(b - 1) + 1
-                If BigAAdder(b) > &H100 Then
+                If BigAAdder(b) >= &H100 Then
                     BigAAdder(b) -= &H100
                     BigABanks(b) = BigABanks(b - 1) + 1
                 Else
