@@ -40,7 +40,10 @@ Module Fixture
         File.WriteAllText(Path.Combine(ListFolder, "scriptlist.lcd"), "Intro" & vbLf)
         File.WriteAllText(Path.Combine(ListFolder, "locationlist.lcd"), (ScriptAt + 1) & vbLf)
         File.WriteAllText(Path.Combine(ListFolder, "blocklist.lcd"), "3" & vbLf)
-        File.WriteAllText(Path.Combine(Application.StartupPath, "lm3jk.tbl"), "0102=K" & vbLf & "41=A" & vbLf)
+        ' JapCheckCheck leaves the table open, so it is written once.
+        If Not File.Exists(Path.Combine(Application.StartupPath, "lm3jk.tbl")) Then
+            File.WriteAllText(Path.Combine(Application.StartupPath, "lm3jk.tbl"), "0102=K" & vbLf & "41=A" & vbLf)
+        End If
 
         RomPath = RomFile
         MainRegKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(KeyName)
