@@ -17,9 +17,9 @@ Public Class Script
     Private Sub ScriptList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ScriptList.SelectedIndexChanged
         If ScriptList.SelectedIndex = -1 Then Exit Sub
         LoadScriptBlocks(ScriptList)
-        BlockNum.Value = 1
+        ' A change of block number shows the block itself.
+        If BlockNum.Value = 1 Then ShowBlock() Else BlockNum.Value = 1
         BlockNum.Maximum = Val(BlockNumbers(ScriptList.SelectedIndex))
-        ShowBlock()
     End Sub
 
     Private Sub BlockNum_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BlockNum.ValueChanged
