@@ -97,10 +97,14 @@ Public Class Dictionary
 
     Private Sub DictList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DictList.SelectedIndexChanged
         If DictList.SelectedIndex <> -1 Then
+            ' AutoSave waits while the chosen entry is shown, so that showing it saves nothing.
+            Dim AutoSave As Boolean = DictAutoSave
+            DictAutoSave = False
             DictBox.Text = ""
             PreEntry = BigArray(DictList.SelectedIndex)
             EntryLen = Len(PreEntry)
             SpecialDisplay(PreEntry, DictBox, EntryLen)
+            DictAutoSave = AutoSave
         End If
     End Sub
 

@@ -60,9 +60,9 @@ Public Class cGraphicFont : Implements IDisposable
                 str &= "x"
             End If
         Next
-        ' InStr and InStrRev are 1-based, so "..xxxx.." gives 3 and 6, a rect starting at
-        ' srcRect.X + 3 with width 3.
-        Dim trimLen As Point = New Point(InStr(str, "x"), InStrRev(str, "x"))
+        ' InStr and InStrRev are 1-based, so "..xxxx.." gives 2 and 6, a rect starting at
+        ' srcRect.X + 2 with width 4.
+        Dim trimLen As Point = New Point(InStr(str, "x") - 1, InStrRev(str, "x"))
         If trimLen.Y = 0 Then trimLen.X = 0 : trimLen.Y = SpaceSize ' Handles spaces
         Dim returnRect As New RectangleF(trimLen.X + srcRect.X, srcRect.Y, trimLen.Y - trimLen.X, srcRect.Height)
         If debug Then Console.WriteLine("")

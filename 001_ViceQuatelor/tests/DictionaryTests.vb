@@ -65,6 +65,19 @@ Public Class DictionaryTests
     End Sub
 
     <Fact>
+    Public Sub ChoosingAnEntryWithAutoSaveLeavesItAsItWas()
+        Ui.Run(Sub()
+                   Dim RomFile = NewRom()
+                   Dim Window = OpenDictionary()
+                   Window.CheckBox2.Checked = True
+                   Window.DictList.SelectedIndex = 1
+                   Window.CheckBox2.Checked = False
+                   Assert.Equal("a&NLb", Window.DictBox.Text)
+                   Assert.StartsWith("hello" & ChrW(&H14) & "a" & ChrW(&H90) & "b" & ChrW(&H14) & "w2", Read(RomFile, TextAt, 20))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ARenameIsStoredInDictlist()
         Ui.Run(Sub()
                    NewRom()

@@ -80,6 +80,30 @@ Public Class ScriptTests
     End Sub
 
     <Fact>
+    Public Sub ARowWithALetterOnePixelWideIsDrawn()
+        Ui.Run(Sub()
+                   Dim Blank As Byte() = File.ReadAllBytes(FontFile)
+                   Try
+                       ' "!" is cell 1: one column of ink at the left of its cell.
+                       Using Sheet As New Bitmap(256, 256)
+                           For Y As Integer = 2 To 13
+                               Sheet.SetPixel(16, Y, Color.Black)
+                           Next
+                           Sheet.Save(FontFile, Imaging.ImageFormat.Png)
+                       End Using
+                       NewRom()
+                       My.Forms.Dictionary.Show()
+                       Dim Editor = OpenScript()
+                       Editor.ScriptRTB.Text = "x y&NLab!"
+                       ' Two blank letters, 4 wide, spaced 5, after a padding of 5.
+                       Assert.Equal(255, CType(Editor.Render.Image, Bitmap).GetPixel(5 + 4 + 5 + 4 + 5, Editor.Render.Height \ 5 + 8).A)
+                   Finally
+                       File.WriteAllBytes(FontFile, Blank)
+                   End Try
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DictionaryCodesAndPausesExpandInThePreview()
         Ui.Run(Sub()
                    NewRom()

@@ -97,10 +97,14 @@ Public Class Dictionary
 
     Private Sub DictList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DictList.SelectedIndexChanged
         If DictList.SelectedIndex <> -1 Then
+            ' AutoSave waits while the chosen entry is shown, so that showing it saves nothing.
+            Dim AutoSave As Boolean = DictAutoSave
+            DictAutoSave = False
             DictBox.Text = ""
             PreEntry = BigArray(DictList.SelectedIndex)
             EntryLen = Len(PreEntry)
             SpecialDisplay(PreEntry, DictBox, EntryLen)
+            DictAutoSave = AutoSave
         End If
     End Sub
 
@@ -168,8 +172,8 @@ Public Class Dictionary
     End Sub
 
     Private Sub DictBox_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DictBox.TextChanged
-        ' With AutoSave on, every text change calls SaveDictionary, including the clear that
-        ' happens on selection.
+        ' With AutoSave on, every change to the box calls SaveDictionary, but for the showing of a
+        ' chosen entry.
         If DictAutoSave = True Then
             BigArrayMod(DictList.SelectedIndex) = DictBox.Text
             SaveDictionary()
