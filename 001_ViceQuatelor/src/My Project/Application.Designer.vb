@@ -1,6 +1,6 @@
 Namespace My
 
-    ' Starts the program with MDIMain as its main form.
+    ' Starts the program with MDIMain as its main form. Compiled into both programs.
     Partial Friend Class MyApplication
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
@@ -14,7 +14,7 @@ Namespace My
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.Vice_Quatelor.MDIMain
+            Me.MainForm = MDIMain
         End Sub
     End Class
 End Namespace
