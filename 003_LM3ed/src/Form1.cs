@@ -49,13 +49,14 @@ namespace LM3ed
         /// </summary>
         void LoadJtable()
         {
-            StreamReader sr = new StreamReader("jap.tbl");
-            while (!sr.EndOfStream)
+            using (StreamReader sr = new StreamReader("jap.tbl"))
             {
-                string[] found = sr.ReadLine().Split('=');
-                jtabchr[HexToDec(found[0])] = found[1].Trim();
+                while (!sr.EndOfStream)
+                {
+                    string[] found = sr.ReadLine().Split('=');
+                    jtabchr[HexToDec(found[0])] = found[1].Trim();
+                }
             }
-            sr.Close();
         }
 
         /// <summary>
@@ -68,13 +69,14 @@ namespace LM3ed
             {
                 etabchr[i] = "[" + DecToHex(i) + "]";
             }
-            StreamReader sr2 = new StreamReader("eng.tbl");
-            while (!sr2.EndOfStream)
+            using (StreamReader sr2 = new StreamReader("eng.tbl"))
             {
-                string[] found = sr2.ReadLine().Split('=');
-                etabchr[HexToDec(found[0])] = found[1].Trim();
+                while (!sr2.EndOfStream)
+                {
+                    string[] found = sr2.ReadLine().Split('=');
+                    etabchr[HexToDec(found[0])] = found[1].Trim();
+                }
             }
-            sr2.Close();
 
         }
 
