@@ -21,6 +21,8 @@ Public Class Dictionary
     End Sub
 
     Private Sub Dictionary_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' AutoSave follows the box, which a new window shows unchecked.
+        DictAutoSave = CheckBox2.Checked
         'Load The Names of the Dictionary Sections
         Try
             Dim appPath As String = Application.StartupPath
@@ -45,11 +47,8 @@ Public Class Dictionary
                     i = &H0
                 End If
 
-                ' Blank lines get no list row but still use up a code and a slot in DictListNames
-                ' and DictListItems.
-                If strReaderLine.Length > 0 Then
-                    Me.DictList.Items.Add((label & Dec2Hex(i) & " - " & strReaderLine))
-                End If
+                ' Every line, a blank one too, gets its row, so that row n stays entry n.
+                Me.DictList.Items.Add((label & Dec2Hex(i) & " - " & strReaderLine))
 
                 DictListNames(count) = label & Dec2Hex(i) & " - "
 
@@ -108,7 +107,7 @@ Public Class Dictionary
         End If
     End Sub
 
-    Private Sub DictBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles DictBox.KeyPress
+    Private Sub DictBox_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DictBox.KeyUp
         BigArrayMod(DictList.SelectedIndex) = DictBox.Text
     End Sub
 
@@ -159,9 +158,7 @@ Public Class Dictionary
     End Sub
 
     Private Sub CheckBox2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox2.CheckedChanged
-        ' This flips DictAutoSave rather than reading Checked, so the flag matches the box only if
-        ' both start out off.
-        If DictAutoSave = True Then
+        If CheckBox2.Checked = False Then
             DictAutoSave = False
         Else
             DictAutoSave = True

@@ -126,8 +126,8 @@ Module ModGlobal
     End Function
     ''' <summary>
     ''' Writes two hex digits per character and pads single-digit values: "A" gives "41" and Chr(10)
-    ''' gives "0A". AscW returns the UTF-16 code, so a character above FF yields three or four
-    ''' digits with no separator.
+    ''' gives "0A". Asc gives the byte that the code page holds for the character, so "‚", read
+    ''' from byte 82, gives "82".
     ''' </summary>
     Public Function Ascii2Hex(ByVal AsciiText As String) As String
         Dim Count, AsciiCode As Integer
@@ -140,24 +140,23 @@ Module ModGlobal
             TempHex = ""
             AsciiBlock = Mid(AsciiText, Count, 1)
             AsciiCode = Asc(AsciiBlock)
-            ' Asc goes through the ANSI code page and Chr converts back, so AscW sees the
-            ' character that the code page assigns to that byte.
-            TempHex = TempHex & Hex(AscW(Chr(AsciiCode)))
+            ' Asc goes through the ANSI code page, so it gives the byte the character stands for.
+            TempHex = TempHex & Hex(AsciiCode)
 
             If Len(TempHex) = 1 Then
-                TheHex = TheHex & TempHex2 & Hex(AscW(Chr(AsciiCode)))
+                TheHex = TheHex & TempHex2 & Hex(AsciiCode)
             Else
-                TheHex = TheHex & Hex(AscW(Chr(AsciiCode)))
+                TheHex = TheHex & Hex(AsciiCode)
             End If
 
         Next
 
         Ascii2Hex = TheHex
     End Function
-    Public Sub Array2String(TheArray() As String, TheString As String)
+    Public Sub Array2String(TheArray() As String, ByRef TheString As String)
         TheString = Join(TheArray, DELIMITER)
     End Sub
-    Public Sub String2Array(ByVal TheString As String, TheArray() As String)
+    Public Sub String2Array(ByVal TheString As String, ByRef TheArray() As String)
         TheArray = Split(TheString, DELIMITER)
     End Sub
     ''' <summary>
@@ -260,7 +259,7 @@ Module ModGlobal
                                 theString = theString & "&'t"
                             Case Hex2Ascii("8D")
                                 Specials = Specials + 1
-                                theString = theString & "&_] "
+                                theString = theString & "&_]"
                             Case Hex2Ascii("92")
                                 Specials = Specials + 1
                                 theString = theString & "&.]"
@@ -455,9 +454,9 @@ APG36:
                         Final2 = Final2 & "*"
                     Case Hex2Ascii("FF")
                         ' FF, F2 and the byte after them form a pause. "&FF&F2&1E" shows
-                        ' "[Pause.30ms]", because 1E is 30. An FF not followed by F2 adds nothing,
-                        ' and the bytes after it are handled on their own.
-                        If Mid(TheRealString, counteris + 1, 1) = Hex2Ascii("F2") Then
+                        ' "[Pause.30ms]", because 1E is 30. An FF not followed by F2 and a byte
+                        ' adds nothing, and the bytes after it are handled on their own.
+                        If Mid(TheRealString, counteris + 1, 1) = Hex2Ascii("F2") And Len(TheRealString) > counteris + 1 Then
                             Final2 = Final2 & "[Pause." & CStr(Asc(Mid(TheRealString, counteris + 2, 1))) & "ms]"
                             ' Skips the F2 and the duration byte, which are already shown.
                             counteris = counteris + 2
@@ -519,6 +518,14 @@ APG36:
                     If Len(StringTwo) > 27 Then
                         StringThree = Mid(StringTwo, 28)
                         StringTwo = Mid(StringTwo, 1, 27)
+                    End If
+                    If Len(StringThree) > 27 Then
+                        StringFour = Mid(StringThree, 28)
+                        StringThree = Mid(StringThree, 1, 27)
+                    End If
+                    If Len(StringFour) > 27 Then
+                        StringFive = Mid(StringFour, 28)
+                        StringFour = Mid(StringFour, 1, 27)
                     End If
                 Case 2
                     StringOne = MyArray(0)
@@ -785,6 +792,7 @@ APG36:
                 ' Read the next line.
                 tmp_String = sr.ReadLine
             End While
+            sr.Close()
 
             Dim ThisString, ThisByteString As String
             ThisString = ScriptBlocks(BlockIndex - 1)
@@ -809,14 +817,16 @@ APG36:
                 counteris = 0
 
                 ' Slots are scanned from 0 upward, and the first slot matching either the
-                ' one-character or the two-character hex wins. Setting counteris to 2225 ends the
-                ' loop after the increment. A position with no match adds nothing.
+                ' one-character or the two-character hex wins; a two-character match uses up the
+                ' next byte too. Setting counteris to 2225 ends the loop after the increment. A
+                ' position with no match adds nothing.
                 Do Until counteris > 2225
                     If LastArray = CustomArray1(counteris) Then
                         ThisByteString = ThisByteString & CustomArray2(counteris)
                         counteris = 2225
                     ElseIf NextArray = CustomArray1(counteris) Then
                         ThisByteString = ThisByteString & CustomArray2(counteris)
+                        StoredCharPos = StoredCharPos + 1
                         counteris = 2225
                     End If
                     counteris = counteris + 1
@@ -829,8 +839,10 @@ APG36:
 
     ''' <summary>
     ''' Searches BigArrayMod from SearchStartIndex through 511 and selects the first entry
-    ''' containing SearchString. NextPos holds the 1-based match position between calls, and
-    ''' StartNew sets it back to 1. A start index above 511 goes straight to the not-found message.
+    ''' containing SearchString. NextPos holds the 1-based place after the match between calls, so
+    ''' that a call with StartNew False finds the next match, and StartNew sets it back to 1. Each
+    ''' later entry is searched from its start. A start index above 511 goes straight to the
+    ''' not-found message.
     ''' </summary>
     Sub SearchDictionary(ByVal SearchStartIndex As Integer, ByVal SearchString As String, ByVal StartNew As Boolean)
         If StartNew Then
@@ -844,13 +856,14 @@ APG36:
 
             If PosOfMatch > 0 Then
 
-                ' The match position is kept for the next call made with StartNew False.
-                NextPos = PosOfMatch
+                ' The place after the match is kept for the next call made with StartNew False.
+                NextPos = PosOfMatch + 1
                 Vice_Quatelor.Dictionary.DictList.SelectedIndex = CounterI
 
                 Exit Sub
 
             End If
+            NextPos = 1
 
         Next
 
@@ -880,7 +893,7 @@ APG36:
             Exit Sub
         End Try
         ' An empty first row means there is nothing to draw.
-        If string1 = "" Then Exit Sub
+        If string1 = "" Then FontImage.Dispose() : Exit Sub
 
         grafont = New cGraphicFont(FontImage, Color.Black)
         grafont.LetterSpacing = 5
@@ -1142,6 +1155,14 @@ APG36:
                     If Len(StringTwo) > 28 Then
                         StringThree = Mid(StringTwo, 28)
                         StringTwo = Mid(StringTwo, 1, 27)
+                    End If
+                    If Len(StringThree) > 28 Then
+                        StringFour = Mid(StringThree, 28)
+                        StringThree = Mid(StringThree, 1, 27)
+                    End If
+                    If Len(StringFour) > 28 Then
+                        StringFive = Mid(StringFour, 28)
+                        StringFour = Mid(StringFour, 1, 27)
                     End If
                 Case 2
                     StringOne = MyArray(0)

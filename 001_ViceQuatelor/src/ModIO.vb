@@ -123,11 +123,9 @@ Finish:
             BigABA += Adder
             BigABA += Banks
         Next
-        ' 511 entries at 2 bytes each make 1022 bytes.
-        If Len(BigABA) > 1022 Then BigABA = Mid(BigABA, 1, 1022)
-
-        ' A short table aborts before the file is opened, so the ROM is left unchanged.
-        If Len(BigABA) < 1022 Then
+        ' 511 entries at 2 bytes each make 1022 bytes. An offset or bank that fits no byte makes
+        ' the table longer, and that aborts before the file is opened, so the ROM is left unchanged.
+        If Len(BigABA) <> 1022 Then
             MsgBox("There was an unexpected exception.", MsgBoxStyle.OkOnly, "ROM not saved.")
             Exit Sub
         End If
@@ -223,8 +221,9 @@ Finish:
         ' Script blocks are separated by 0x00 bytes.
         ScriptBlocks = Split(D, Hex2Ascii("00"))
 
-        ' Records lengths for blocks 0 to 130. An empty first block stops the loop after block 0.
-        For I = 0 To 130
+        ' Records lengths for blocks 0 to 130, or to the last block read. An empty first block stops
+        ' the loop after block 0.
+        For I = 0 To Math.Min(130, UBound(ScriptBlocks))
             BlockLen(I) = Len(ScriptBlocks(I))
 
             If BlockLen(0) = 0 Then Exit For
@@ -304,8 +303,9 @@ Finish:
 
         Dim SpacerLength As Integer = 0
         ' Pads with spaces to the old length so the old block's tail is overwritten. For example,
-        ' 14 encoded bytes in a 20-byte block get 6 spaces.
-        EC = Trim(EC)
+        ' 14 encoded bytes in a 20-byte block get 6 spaces. Only trailing spaces are trimmed, so
+        ' the text keeps its place.
+        EC = RTrim(EC)
         SpacerLength = BlockLength - Len(EC)
         If SpacerLength > 0 Then EC += Space(SpacerLength)
 

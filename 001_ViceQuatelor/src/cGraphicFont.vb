@@ -128,7 +128,7 @@ skip:
         Dim sentRect As RectangleF = New RectangleF(cellX * cellSize.Width, cellY * cellSize.Height, cellSize.Width, cellSize.Height)
         If debug Then Console.WriteLine("Cell at X: " & cellX & " Y: " & cellY & "(" & sentRect.X & "," & sentRect.Y & ")")
         On Error GoTo skip
-        getCell = copyRect(grfFont, sentRect).Clone
+        getCell = copyRect(grfFont, sentRect)
 skip:
 
     End Function
@@ -145,18 +145,20 @@ skip:
 
         Dim cm As System.Drawing.Imaging.ColorMatrix
         ' The alpha column sums all four source channels, so the glyph shape survives; the last
-        ' row sets the new colour.
+        ' row sets the new colour, each channel as a fraction of 255.
         cm = New System.Drawing.Imaging.ColorMatrix(New Single()() _
          {New Single() {0, 0, 0, 1, 0}, _
           New Single() {0, 0, 0, 1, 0}, _
           New Single() {0, 0, 0, 1, 0}, _
           New Single() {0, 0, 0, 1, 0}, _
-          New Single() {recolor.R, recolor.G, recolor.B, 0, 1}})
+          New Single() {recolor.R / 255.0F, recolor.G / 255.0F, recolor.B / 255.0F, 0, 1}})
 
         ia.SetColorMatrix(cm)
 
         g.DrawImage(bmp, rect, 0, 0, bmp.Width, bmp.Height, GraphicsUnit.Pixel, ia)
-        Return retval.Clone()
+        g.Dispose()
+        ia.Dispose()
+        Return retval
     End Function
     Public Function getString(ByVal fntText As String) As Bitmap
         Dim bmp(Len(fntText)) As Bitmap
@@ -182,7 +184,9 @@ skip:
         Dim right As Integer = 0
         For i = 1 To Len(fntText)
             If Recolor Then
-                gg.DrawImage(colorImage(bmp(i), Foreground), New Point(right, 0))
+                Dim colored As Bitmap = colorImage(bmp(i), Foreground)
+                gg.DrawImage(colored, New Point(right, 0))
+                colored.Dispose()
             Else
                 gg.DrawImage(bmp(i), New Point(right, 0))
             End If
@@ -192,12 +196,13 @@ skip:
         gg.Dispose()
 
         If Shadow Then
-            Dim shadowChar = New Bitmap(colorImage(render.Clone, Color.Black))
-            Dim shadowDest As New Bitmap(render.Width + ShadowOffset, render.Height, Imaging.PixelFormat.Format32bppPArgb)
+            Dim shadowChar = colorImage(render, Color.Black)
+            Dim shadowDest As New Bitmap(render.Width + ShadowOffset, render.Height + ShadowOffset, Imaging.PixelFormat.Format32bppPArgb)
             Dim shadowGraphic As Graphics = Graphics.FromImage(shadowDest)
             ' The shadow is drawn first so the text lands on top of it.
             shadowGraphic.DrawImage(shadowChar, New Point(ShadowOffset, ShadowOffset))
             shadowGraphic.DrawImage(render, New Point(0, 0))
+            render.Dispose()
             render = shadowDest.Clone
             shadowChar.dispose()
             shadowDest.Dispose()
@@ -208,10 +213,14 @@ skip:
         Dim result As New Bitmap(((render.Width + LeftPadding + RightPadding) * RenderSize), render.Height * RenderSize, Imaging.PixelFormat.Format32bppPArgb)
         Dim resultGraphics As Graphics = Graphics.FromImage(result)
         ' The background is filled before the text so that it sits behind the text.
-        resultGraphics.FillRectangle(New SolidBrush(Background), 0.0F, 0.0F, (render.Width + LeftPadding + RightPadding) * RenderSize, render.Height * RenderSize)
+        Dim backBrush As New SolidBrush(Background)
+        resultGraphics.FillRectangle(backBrush, 0.0F, 0.0F, (render.Width + LeftPadding + RightPadding) * RenderSize, render.Height * RenderSize)
         resultGraphics.DrawImage(render, New RectangleF(LeftPadding * RenderSize, 0, render.Width * RenderSize, render.Height * RenderSize))
+        backBrush.Dispose()
+        resultGraphics.Dispose()
+        render.Dispose()
 
-        getString = result.Clone
+        getString = result
 skip:
     End Function
 

@@ -18,12 +18,20 @@ Public Class DictionaryTests
     Public Sub OpeningListsTheNamesAndShowsEntryZero()
         Ui.Run(Sub()
                    NewRom()
+                   ' A blank name still has its row, so the rows stay in step with the entries.
+                   Dim Names = File.ReadAllLines(Path.Combine(ListFolder, "dictlist.lcd"))
+                   Names(3) = ""
+                   File.WriteAllLines(Path.Combine(ListFolder, "dictlist.lcd"), Names)
                    Dim Window = OpenDictionary()
                    Assert.Equal(512, Window.DictList.Items.Count)
                    Assert.Equal("0A00 - Name 0", Window.DictList.Items(0))
+                   Assert.Equal("0A03 - ", Window.DictList.Items(3))
+                   Assert.Equal("0A04 - Name 4", Window.DictList.Items(4))
                    Assert.Equal("0B00 - Name 256", Window.DictList.Items(256))
                    Assert.Equal("0BFF - Name 511", Window.DictList.Items(511))
                    Assert.Equal("hello", Window.DictBox.Text)
+                   Window.DictList.SelectedIndex = 4
+                   Assert.Equal("w4", Window.DictBox.Text)
                End Sub)
     End Sub
 
@@ -43,7 +51,9 @@ Public Class DictionaryTests
                    Dim RomFile = NewRom()
                    Dim Window = OpenDictionary()
                    Window.DictList.SelectedIndex = 2
-                   Window.DictBox.Text = "two&NL"
+                   Window.DictBox.Text = ""
+                   TypeInto(Window.DictBox, "two&NL")
+                   Window.DictList.SelectedIndex = 3
                    Window.SaveBut.PerformClick()
                    Assert.Contains("b" & ChrW(&H14) & "two" & ChrW(&H90) & ChrW(&H14) & "w3" & ChrW(&H14), Read(RomFile, TextAt, 40))
                    Reopen()
@@ -157,11 +167,11 @@ Public Class DictionaryTests
         Ui.Run(Sub()
                    Dim RomFile = NewRom()
                    Dim Window = OpenDictionary()
-                   Window.DictBox.Text = "a&'vb&.]&!!&FF&F2&1E*[}"
+                   Window.DictBox.Text = "a&'vb&.]&_]&!!&FF&F2&1E*[}"
                    Window.SaveBut.PerformClick()
-                   Assert.StartsWith("a" & ChrW(&H8A) & "b" & ChrW(&H92) & ChrW(&H1B) & ChrW(&HFF) & ChrW(&HF2) & ChrW(&H1E) & ChrW(&H88) & "\" & ChrW(&H1E) & ChrW(&H14), Read(RomFile, TextAt, 20))
+                   Assert.StartsWith("a" & ChrW(&H8A) & "b" & ChrW(&H92) & ChrW(&H8D) & ChrW(&H1B) & ChrW(&HFF) & ChrW(&HF2) & ChrW(&H1E) & ChrW(&H88) & "\" & ChrW(&H1E) & ChrW(&H14), Read(RomFile, TextAt, 20))
                    Reopen()
-                   Assert.Equal("a&'vb&.]&!!&FF&F2&1E*[}", My.Forms.Dictionary.DictBox.Text)
+                   Assert.Equal("a&'vb&.]&_]&!!&FF&F2&1E*[}", My.Forms.Dictionary.DictBox.Text)
                End Sub)
     End Sub
 
@@ -170,7 +180,7 @@ Public Class DictionaryTests
     ''' </summary>
     <Fact>
     Public Sub ThePointerTableMovesToTheNextBankAt256()
-        Ui.Run(Sub()
+        Dim Said = Ui.Run(Sub()
                    Dim RomFile = NewRom()
                    Dim Window = OpenDictionary()
                    Window.DictBox.Text = New String("x"c, 255)
@@ -181,6 +191,12 @@ Public Class DictionaryTests
                    Window.SaveBut.PerformClick()
                    Table = Read(RomFile, TableAt, 1022)
                    Assert.Equal(ChrW(255) & ChrW(&HC5) & ChrW(3) & ChrW(&HC6), Table.Substring(0, 4))
+                   ' An offset of 345 fits no byte: nothing is written.
+                   Dim Before = File.ReadAllBytes(RomFile)
+                   Window.DictBox.Text = New String("x"c, 600)
+                   Window.SaveBut.PerformClick()
+                   Assert.Equal(Before, File.ReadAllBytes(RomFile))
                End Sub)
+        Assert.Equal({"There was an unexpected exception."}, Said)
     End Sub
 End Class

@@ -31,7 +31,7 @@ Module Fixture
         Entries(1) = "a" & ChrW(&H90) & "b"
         Entries(300) = "far away"
         Put(Rom, TextAt, String.Join(ChrW(&H14), Entries) & ChrW(&H14))
-        Put(Rom, ScriptAt, Block1 & ChrW(0) & "Second" & ChrW(0) & ChrW(1) & ChrW(2) & "A" & ChrW(0))
+        Put(Rom, ScriptAt, Block1 & ChrW(0) & "Second" & ChrW(0) & ChrW(1) & ChrW(2) & "A" & ChrW(&H82) & ChrW(0))
         Dim RomFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".smc")
         File.WriteAllBytes(RomFile, Rom)
 
@@ -40,10 +40,7 @@ Module Fixture
         File.WriteAllText(Path.Combine(ListFolder, "scriptlist.lcd"), "Intro" & vbLf)
         File.WriteAllText(Path.Combine(ListFolder, "locationlist.lcd"), (ScriptAt + 1) & vbLf)
         File.WriteAllText(Path.Combine(ListFolder, "blocklist.lcd"), "3" & vbLf)
-        ' JapCheckCheck leaves the table open, so it is written once.
-        If Not File.Exists(Path.Combine(Application.StartupPath, "lm3jk.tbl")) Then
-            File.WriteAllText(Path.Combine(Application.StartupPath, "lm3jk.tbl"), "0102=K" & vbLf & "41=A" & vbLf)
-        End If
+        File.WriteAllText(Path.Combine(Application.StartupPath, "lm3jk.tbl"), "0102=K" & vbLf & "02=X" & vbLf & "41=A" & vbLf & "82=B" & vbLf)
 
         RomPath = RomFile
         MainRegKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(KeyName)

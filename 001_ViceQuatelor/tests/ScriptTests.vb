@@ -24,6 +24,16 @@ Public Class ScriptTests
                    Assert.Equal({"Intro"}, Editor.ScriptList.Items.Cast(Of String)())
                    Assert.Equal("Hi there&NLfriend", Editor.ScriptRTB.Text)
                    Assert.Equal(3, Editor.BlockNum.Maximum)
+                   ' A script whose blocks fill fewer than 131 places in the bytes read.
+                   Using Rom As New FileStream(RomPath, FileMode.Open)
+                       Rom.Position = ScriptAt
+                       Rom.Write(Enumerable.Repeat(CByte(AscW("x"c)), 15200).ToArray(), 0, 15200)
+                       Rom.Position = ScriptAt + 2
+                       Rom.WriteByte(0)
+                   End Using
+                   Editor.ScriptList.SelectedIndex = -1
+                   Editor.ScriptList.SelectedIndex = 0
+                   Assert.Equal("xx", Editor.ScriptRTB.Text)
                End Sub)
     End Sub
 
@@ -111,6 +121,9 @@ Public Class ScriptTests
                    Dim Editor = OpenScript()
                    Editor.ScriptRTB.Text = "&0A&00 &0B&2C&FF&F2&1E"
                    Assert.Equal("hello far away[Pause.30ms]", Editor.PreBox.Text)
+                   ' A pause whose length is still to be typed.
+                   Editor.ScriptRTB.Text = "Hi&FF&F2"
+                   Assert.StartsWith("Hi", Editor.PreBox.Text)
                End Sub)
     End Sub
 
@@ -121,7 +134,7 @@ Public Class ScriptTests
                    Dim Editor = OpenScript()
                    Editor.BlockNum.Value = 3
                    Editor.JPreCheck.Checked = True
-                   Assert.Equal("KA", Editor.PreBox.Text)
+                   Assert.Equal("KAB", Editor.PreBox.Text)
                End Sub)
     End Sub
 

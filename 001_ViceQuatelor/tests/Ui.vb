@@ -74,4 +74,16 @@ Module Ui
     Public Sub Press(ByVal Target As Control, ByVal Key As Char)
         GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, {New KeyPressEventArgs(Key)})
     End Sub
+
+    ''' <summary>
+    ''' Types text into a box as the keyboard would: each key is pressed before its character is in
+    ''' the box, and let go after.
+    ''' </summary>
+    Public Sub TypeInto(ByVal Target As TextBoxBase, ByVal Text As String)
+        For Each Key As Char In Text
+            Press(Target, Key)
+            Target.SelectedText = Key
+            GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, {New KeyEventArgs(Keys.None)})
+        Next
+    End Sub
 End Module

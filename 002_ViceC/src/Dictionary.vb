@@ -23,6 +23,8 @@ Public Class Dictionary
 
         Dim TotalWords As Long, Tmp As String, Filepath As String, BlockGet As String, CharTable As Long
         Dim FileReader As System.IO.StreamReader
+        ' AutoSave follows the box, which a new window shows unchecked.
+        DictAutoSave = CheckBox2.Checked
 
         Try
 
@@ -43,10 +45,8 @@ Public Class Dictionary
                 If TotalWords = 256 Then
                     TotalWords = 0
                 End If
-                ' A blank line still uses up a number and an array slot, but it gets no list row.
-                If Tmp.Length > 0 Then
-                    DictList.Items.Add(BlockGet + Dec2Hex(TotalWords) + " - " + Tmp)
-                End If
+                ' A blank line gets its list row too, so that row n stays word n.
+                DictList.Items.Add(BlockGet + Dec2Hex(TotalWords) + " - " + Tmp)
                 DictListNames(CharTable) = BlockGet + Dec2Hex(TotalWords) + " - "
                 DictListItems(CharTable) = Tmp
 
@@ -108,9 +108,8 @@ Public Class Dictionary
         End If
     End Sub
 
-    Private Sub DictBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles DictBox.KeyPress
-        ' KeyPress fires before the typed character reaches Text, so this copy is one keystroke
-        ' behind.
+    Private Sub DictBox_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DictBox.KeyUp
+        ' KeyUp comes once the key's change is in Text, so this copy holds the last keystroke.
         BigArrayMod(DictList.SelectedIndex) = DictBox.Text
     End Sub
 
@@ -162,9 +161,7 @@ Public Class Dictionary
     End Sub
 
     Private Sub CheckBox2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox2.CheckedChanged
-        ' This flips the flag instead of reading Checked, so it only matches the box if
-        ' DictAutoSave starts False.
-        If DictAutoSave = True Then
+        If CheckBox2.Checked = False Then
             DictAutoSave = False
         Else
             DictAutoSave = True

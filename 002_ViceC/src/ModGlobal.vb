@@ -56,7 +56,7 @@ Module ModGlobal
     Public Specials As Integer
     ''' <summary>
     ''' Character position inside a dictionary entry where SearchDictionary resumes. It keeps its
-    ''' value between calls and is reset only when a new search starts.
+    ''' value between calls and is reset when a new search starts or moves on to the next entry.
     ''' </summary>
     Private NextPos As Integer
     Public Preview As Integer
@@ -161,9 +161,8 @@ Module ModGlobal
     End Function
 
     ''' <summary>
-    ''' Each character becomes its Unicode code point in hex, padded to two digits, so "Az" gives
-    ''' "417A". Characters above U+00FF give three or four digits, which means the output is not
-    ''' always twice the input length.
+    ''' Each character becomes the byte that the code page holds for it, in hex, padded to two
+    ''' digits, so "Az" gives "417A" and "‚", read from byte 82, gives "82".
     ''' </summary>
     Function Ascii2Hex(ByVal AsciiText As String) As String
         'Convert an ASCII string to hexidecimal strings
@@ -179,23 +178,23 @@ Module ModGlobal
             TheNumber = ""
             AsciiSubString = Mid(AsciiText, I, 1)
             AsciiNumeric = Asc(AsciiSubString)
-            TheNumber = TheNumber & Hex(AscW(Chr(AsciiNumeric)))
+            TheNumber = TheNumber & Hex(AsciiNumeric)
             If Len(TheNumber) = 1 Then
-                OutputText = OutputText & NewZero & Hex(AscW(Chr(AsciiNumeric)))
+                OutputText = OutputText & NewZero & Hex(AsciiNumeric)
             Else
-                OutputText = OutputText & Hex(AscW(Chr(AsciiNumeric)))
+                OutputText = OutputText & Hex(AsciiNumeric)
             End If
         Next
         Ascii2Hex = OutputText 'Return the results
 
     End Function
 
-    Sub Array2String(ByVal TheArray() As String, ByVal TheString As String)
+    Sub Array2String(ByVal TheArray() As String, ByRef TheString As String)
         'Convert an array to a single string
         TheString = Join(TheArray, DELIMITER)
     End Sub
 
-    Sub String2Array(ByVal TheString As String, ByVal TheArray() As String)
+    Sub String2Array(ByVal TheString As String, ByRef TheArray() As String)
         'Convert a string to an array
         TheArray = Split(TheString, DELIMITER)
     End Sub
@@ -319,7 +318,7 @@ Module ModGlobal
 
                                 Case Hex2Ascii("8D")
                                     Specials = Specials + 1
-                                    ReturnText = ReturnText + "&_] "
+                                    ReturnText = ReturnText + "&_]"
 
                                 Case Hex2Ascii("92")
                                     Specials = Specials + 1
@@ -534,9 +533,9 @@ Module ModGlobal
                     tempbyte = tempbyte + "*"
                 Case Hex2Ascii("FF")
                     ' FF F2 xx is a pause. Its length byte is shown in decimal and both following
-                    ' bytes are skipped. An FF not followed by F2 is dropped, and the bytes after
-                    ' it are read as ordinary text.
-                    If Mid(AsciiText, c + 1, 1) = Hex2Ascii("F2") Then
+                    ' bytes are skipped. An FF not followed by F2 and a byte is dropped, and the
+                    ' bytes after it are read as ordinary text.
+                    If Mid(AsciiText, c + 1, 1) = Hex2Ascii("F2") And Len(AsciiText) > c + 1 Then
                         tempbyte = tempbyte + "[Pause." + CStr(Asc(Mid(AsciiText, c + 2, 1))) + "ms]"
                         c = c + 2
                     End If
@@ -596,11 +595,17 @@ Module ModGlobal
                     sh = Mid(sh, 1, 27)
                 End If
 
-                ' With a single line only two rows are split. Text past 54 characters stays in sc
-                ' without further wrapping.
                 If Len(sa) > 27 Then
                     sc = Mid(sa, 28)
                     sa = Mid(sa, 1, 27)
+                End If
+                If Len(sc) > 27 Then
+                    sd = Mid(sc, 28)
+                    sc = Mid(sc, 1, 27)
+                End If
+                If Len(sd) > 27 Then
+                    se = Mid(sd, 28)
+                    sd = Mid(sd, 1, 27)
                 End If
             Case 2
                 sh = TheArray(0)
@@ -878,6 +883,7 @@ Module ModGlobal
 
             sLine = objReader.ReadLine
         Loop
+        objReader.Close()
 
         ' BlockIndex is one-based here too. A value of 0 indexes below the array.
         currentblock = ScriptBlocks(BlockIndex - 1)
@@ -898,8 +904,9 @@ Module ModGlobal
 
 
             ' The first table index whose key equals either the one-character hex or the
-            ' two-character hex wins. Setting counter to the last index ends the loop after this
-            ' pass. A character with no entry adds nothing.
+            ' two-character hex wins; a two-character match uses up the next byte too. Setting
+            ' counter to the last index ends the loop after this pass. A character with no entry
+            ' adds nothing.
             For counter = 0 To 2225
                 If firsttwo = DTEReals(counter) Then
                     disp = disp + DTEVals(counter)
@@ -907,6 +914,7 @@ Module ModGlobal
                 Else
                     If secondtwo = DTEReals(counter) Then
                         disp = disp + DTEVals(counter)
+                        c = c + 1
                         counter = 2225
                     End If
                 End If
@@ -920,9 +928,9 @@ Module ModGlobal
     ''' <summary>
     ''' Searches BigArrayMod entries from SearchStartIndex through 511, case-sensitively. It selects
     ''' the first entry containing SearchString at or after NextPos. StartNew resets NextPos to 1.
-    ''' On a hit NextPos is left at the start of the match, not past it. The same NextPos also
-    ''' applies to each later entry the loop moves on to. An empty SearchString matches the first
-    ''' non-empty entry.
+    ''' On a hit NextPos is left just past the start of the match, so that a call with StartNew
+    ''' False finds the next one. Each later entry the loop moves on to is searched from its start.
+    ''' An empty SearchString matches the first non-empty entry.
     ''' </summary>
     Sub SearchDictionary(ByVal SearchStartIndex As Integer, ByVal SearchString As String, ByVal StartNew As Boolean)
 
@@ -937,10 +945,11 @@ Module ModGlobal
             SearchArray = BigArrayMod(c)
             c2 = InStr(NextPos, SearchArray, SearchString)
             If c2 > 0 Then
-                NextPos = c2
+                NextPos = c2 + 1
                 Dictionary.DictList.SelectedIndex = c
                 Exit Sub
             End If
+            NextPos = 1
         Next c
 
         ' Reached only when no entry from SearchStartIndex onward matched. The list selection is
@@ -970,6 +979,7 @@ Module ModGlobal
 
         ' An empty first row draws nothing, so text that starts with a line break is not rendered.
         If string1 = "" Then
+            rBitmap.Dispose()
             Exit Sub
         End If
 
@@ -1263,6 +1273,14 @@ Module ModGlobal
                 If Len(sa) > 28 Then
                     sc = Mid(sa, 28)
                     sa = Mid(sa, 1, 27)
+                End If
+                If Len(sc) > 28 Then
+                    sd = Mid(sc, 28)
+                    sc = Mid(sc, 1, 27)
+                End If
+                If Len(sd) > 28 Then
+                    se = Mid(sd, 28)
+                    sd = Mid(sd, 1, 27)
                 End If
             Case 2
                 sh = TheArray(0)

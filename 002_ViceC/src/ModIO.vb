@@ -155,10 +155,9 @@ Module ModIO
             BigABA += x
         Next
 
-        If Len(BigABA) > 1022 Then BigABA = Mid(BigABA, 1, 1022)
-        ' A shorter table means some value did not become exactly one character. The save stops
+        ' A longer table means some value did not become exactly one character. The save stops
         ' here before the ROM is opened, so neither the table nor the text is written.
-        If Len(BigABA) < 1022 Then MsgBox("There was an unexpected exception.", MsgBoxStyle.OkOnly, "ROM not saved.") : Exit Sub
+        If Len(BigABA) <> 1022 Then MsgBox("There was an unexpected exception.", MsgBoxStyle.OkOnly, "ROM not saved.") : Exit Sub
         FileOpen(1, theROM, OpenMode.Binary, OpenAccess.Write)
         ' FilePut positions are 1-based, so these write at file offsets 0x24102 and 0x24500. The
         ' text position must match the one LoadDictionary reads from.
@@ -243,9 +242,9 @@ Module ModIO
         ' length.
         ScriptBlocks = Split(BlockString, Hex2Ascii("00"))
         Dim KivEnd As Integer
-        ' Lengths are kept for blocks 0 to 130, and the loop stops early only when block 0 is
-        ' empty.
-        For KivEnd = 0 To 130
+        ' Lengths are kept for blocks 0 to 130, or to the last block read, and the loop stops early
+        ' only when block 0 is empty.
+        For KivEnd = 0 To Math.Min(130, UBound(ScriptBlocks))
             BlockLen(KivEnd) = Len(ScriptBlocks(KivEnd))
             If BlockLen(0) = 0 Then Exit For
         Next
@@ -346,8 +345,8 @@ Module ModIO
 
         Next
         Dim result As Integer = 0
-        ' Trim drops leading and trailing spaces, including any the markup produced.
-        d = Trim(d)
+        ' RTrim drops trailing spaces, including any the markup produced; leading ones stay.
+        d = RTrim(d)
         ' Padding with spaces makes the block exactly fill its old slot, so the terminator after
         ' it and the later blocks keep their places. For example, a length of 40 with 35 converted
         ' characters gets 5 spaces.
