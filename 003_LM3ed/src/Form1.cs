@@ -40,7 +40,7 @@ namespace LM3ed
         /// </summary>
         string DecToHex(int dec)
         {
-            return String.Format("{0:x2}", Convert.ToUInt32(dec.ToString())).ToUpper();
+            return String.Format("{0:x2}", dec).ToUpper();
         }
 
         /// <summary>
@@ -86,7 +86,7 @@ namespace LM3ed
         /// </summary>
         bool specialChk(int num, byte[] theData)
         {
-            if (chkKanji(Int32.Parse(theData[num - 1].ToString())))
+            if (chkKanji(theData[num - 1]))
             {
                 return true;
             }
@@ -233,26 +233,22 @@ namespace LM3ed
         {
             LoadJtable();
             byte[] theData = File.ReadAllBytes("Original.sfc");
-            List<int[]> end = new List<int[]> ();
-            int start = 5000;
-            int end2 = 101;
+            List<int[]> ranges = new List<int[]>();
             SQLiteConnection cn = new SQLiteConnection("data source=" + Application.StartupPath + "\\LM3.db");
             cn.Open();
 
             SQLiteCommand com = new SQLiteCommand("SELECT `start`, `end` from `trans`", cn);
-            com.Parameters.Add("@start", DbType.Int32).Value = start;
-            com.Parameters.Add("@end", DbType.Int32).Value = end2;
 
             SQLiteDataReader sdr0 = com.ExecuteReader();
 
             while (sdr0.Read())
             {
                 int[] pos = new int[] { sdr0.GetInt32(0), sdr0.GetInt32(1) };
-                end.Add(pos);
+                ranges.Add(pos);
             }
             sdr0.Close();
 
-            foreach (int[] set in end)
+            foreach (int[] set in ranges)
             {
                 UpdateHex(set[0], set[1], getText(set[0], set[1], theData, true), cn);
             }
@@ -271,26 +267,22 @@ namespace LM3ed
             LoadEtable();
 
             byte[] theData = File.ReadAllBytes("old.sfc");
-            List<int[]> end = new List<int[]>();
-            int start = 5000;
-            int end2 = 101;
+            List<int[]> ranges = new List<int[]>();
             SQLiteConnection cn = new SQLiteConnection("data source=" + Application.StartupPath + "\\LM3.db");
             cn.Open();
 
             SQLiteCommand com = new SQLiteCommand("SELECT `start`, `end` from `trans`", cn);
-            com.Parameters.Add("@start", DbType.Int32).Value = start;
-            com.Parameters.Add("@end", DbType.Int32).Value = end2;
 
             SQLiteDataReader sdr0 = com.ExecuteReader();
 
             while (sdr0.Read())
             {
                 int[] pos = new int[] { sdr0.GetInt32(0), sdr0.GetInt32(1) };
-                end.Add(pos);
+                ranges.Add(pos);
             }
             sdr0.Close();
 
-            foreach (int[] set in end)
+            foreach (int[] set in ranges)
             {
                 string[] find = getOldText(set[0], set[1], theData);
                 UpdateOldHex(set[0], set[1], find[0], cn);
@@ -310,57 +302,56 @@ namespace LM3ed
         /// </summary>
         string getDTE(byte[] theData, string hex2parse)
         {
-            int start = 0x24200;
-            int end = 0x24600;
-            int num = HexToDec(hex2parse.Substring(0, 2));
-            int num2 = (HexToDec(hex2parse.Substring(2, 2)) * 2);
-            if (num == 10)
+            int pointerTable = 0x24200;
+            int entryText = 0x24600;
+            int half = HexToDec(hex2parse.Substring(0, 2));
+            int pointer = (HexToDec(hex2parse.Substring(2, 2)) * 2);
+            if (half == 10)
             {
-                num = 0;
+                half = 0;
             }
-            else if (num == 11)
+            else if (half == 11)
             {
-                num = 0x200;
+                half = 0x200;
             }
-            num2 = ((start + num) + num2);
-            num = num2 + 1;
-            int num3 = theData[num2];
-            int num4 = theData[num];
-            num4 -= 0xc5;
-            num2 = ((end + num3) + (num4 * 0x100));
-            bool end2 = true;
+            pointer = ((pointerTable + half) + pointer);
+            int low = theData[pointer];
+            int bank = theData[pointer + 1];
+            bank -= 0xc5;
+            int entry = ((entryText + low) + (bank * 0x100));
+            bool reading = true;
             string str = "";
-            int num5 = 0;
-            while (end2)
+            int offset = 0;
+            while (reading)
             {
-                int num6 = theData[num2 + num5];
-                int num7 = theData[(num2 + num5) + 1];
-                int num8 = theData[(num2 + num5) + 2];
+                int code = theData[entry + offset];
+                int arg1 = theData[(entry + offset) + 1];
+                int arg2 = theData[(entry + offset) + 2];
                 // The dictionary entry ends at byte 20 (0x14), not at zero.
-                if (num6 == 20)
+                if (code == 20)
                 {
-                    end2 = false;
+                    reading = false;
                 }
-                else if (num6 == 144)
+                else if (code == 144)
                 {
                     str = str + "\r\n";
                 }
-                else if (num6 == 0x20)
+                else if (code == 0x20)
                 {
                     str = str + " ";
                 }
-                else if (num6 == 255)
+                else if (code == 255)
                 {
                     // FF is followed by two argument bytes, which are kept as raw hex.
-                    str = str + "<[FF][" + DecToHex(num7) + "][" + DecToHex(num8) + "]>";
-                    num5 += 2;
+                    str = str + "<[FF][" + DecToHex(arg1) + "][" + DecToHex(arg2) + "]>";
+                    offset += 2;
                 }
                 else
                 {
-                    str = str + etabchr[num6];
+                    str = str + etabchr[code];
                 }
 
-                num5++;
+                offset++;
             }
             return str;
         }
@@ -371,54 +362,54 @@ namespace LM3ed
         string[] getOldText(int start, int end, byte[] theData)
         {
             string[] ret = new string[2];
-            string str = "";
-            string str2 = "";
+            string text = "";
+            string listing = "";
             for (int i = start; i < end; i++)
             {
 
                 // Packs four bytes into one value to match the fixed sequence 32 07 03 10; it
                 // reads up to three bytes past end.
-                if (HexToDec(String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 3])).ToUpper()) == 0x32070310)
+                if (HexToDec(DecToHex(theData[i]) + DecToHex(theData[i + 1]) + DecToHex(theData[i + 2]) + DecToHex(theData[i + 3])) == 0x32070310)
                 {
-                    str += "<32070310>";
-                    str2 += "<[32][07][03][10]>";
+                    text += "<32070310>";
+                    listing += "<[32][07][03][10]>";
                     i += 3;
                 }
                 else
                 {
                     if (theData[i] == 0x90)
                     {
-                        str += "\r\n";
-                        str2 += "[90]";
+                        text += "\r\n";
+                        listing += "[90]";
                     }
                     else if (theData[i] == 0x20)
                     {
-                        str += " ";
-                        str2 += "[20]";
+                        text += " ";
+                        listing += "[20]";
                     }
                     else if (theData[i] == 0xff)
                     {
-                        str2 = str2 + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
-                        str = str + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
+                        listing = listing + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
+                        text = text + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
                         i += 2;
                     }
                     else if (theData[i] == 10 || theData[i] == 11)
                     {
                         // A dictionary code uses two bytes: the hex column keeps them raw and the
                         // text column gets the expanded entry.
-                        str += getDTE(theData, DecToHex(theData[i]) + DecToHex(theData[i + 1]));
-                        str2 = str2 + "<[" + DecToHex(theData[i]) + "][" + DecToHex(theData[i + 1]) + "]>";
+                        text += getDTE(theData, DecToHex(theData[i]) + DecToHex(theData[i + 1]));
+                        listing = listing + "<[" + DecToHex(theData[i]) + "][" + DecToHex(theData[i + 1]) + "]>";
                         i += 1;
                     }
                     else
                     {
-                        str += etabchr[theData[i]];
-                        str2 += "[" + String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + "]";
+                        text += etabchr[theData[i]];
+                        listing += "[" + DecToHex(theData[i]) + "]";
                     }
                 }
             }
-            ret[0] = str2;
-            ret[1] = str;
+            ret[0] = listing;
+            ret[1] = text;
             return ret;
         }
 
@@ -434,53 +425,53 @@ namespace LM3ed
         /// </summary>
         string getText(int start, int end, byte[] theData, bool hex)
         {
-            string str = "";
-            string str2 = "";
-            bool flag = false;
-            bool flag2 = false;
+            string text = "";
+            string listing = "";
+            bool has92 = false;
+            bool has93 = false;
             for (int i = start; i < end; i++)
             {
-                int num = HexToDec(String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper());
-                if (chkKanji(theData[i]) && num < 2226)
+                int code = HexToDec(DecToHex(theData[i]) + DecToHex(theData[i + 1]));
+                if (chkKanji(theData[i]) && code < 2226)
                 {
-                    str2 = str2 + "[" + String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + "]";
-                    str += jtabchr[num];
+                    listing = listing + "[" + DecToHex(theData[i]) + DecToHex(theData[i + 1]) + "]";
+                    text += jtabchr[code];
                     i++;
                 }
                 else if (theData[i] == 0x90)
                 {
-                    str += "\r\n";
-                    str2 += "[90]";
+                    text += "\r\n";
+                    listing += "[90]";
                 }
                 else if (theData[i] == 0x20)
                 {
-                    str += " ";
-                    str2 += "[20]";
+                    text += " ";
+                    listing += "[20]";
                 }
                 else if (theData[i] == 0x08)
                 {
                     // 0x08 on its own prints as a space.
-                    str += " ";
-                    str2 += "[08]";
+                    text += " ";
+                    listing += "[08]";
                 }
-                else if (HexToDec(String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 3])).ToUpper()) == 0x32070310)
+                else if (HexToDec(DecToHex(theData[i]) + DecToHex(theData[i + 1]) + DecToHex(theData[i + 2]) + DecToHex(theData[i + 3])) == 0x32070310)
                 {
-                    str += "<32070310>";
-                    str2 += "<[32][07][03][10]>";
+                    text += "<32070310>";
+                    listing += "<[32][07][03][10]>";
                     i += 3;
                 }
                 else if (theData[i] == 0xff)
                 {
-                    str = str + "<FF" + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + ">";
-                    str2 = str2 + "<[FF][" + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 1])).ToUpper() + "][" + String.Format("{0:x2}", Convert.ToUInt32(theData[i + 2])).ToUpper() + "]>";
+                    text = text + "<FF" + DecToHex(theData[i + 1]) + DecToHex(theData[i + 2]) + ">";
+                    listing = listing + "<[FF][" + DecToHex(theData[i + 1]) + "][" + DecToHex(theData[i + 2]) + "]>";
                     i += 2;
                 }
                 else
                 {
                     // A single byte indexes the Japanese table directly, and unlisted codes add
                     // nothing.
-                    str += jtabchr[theData[i]];
-                    str2 = str2 + "[" + String.Format("{0:x2}", Convert.ToUInt32(theData[i])).ToUpper() + "]";
+                    text += jtabchr[theData[i]];
+                    listing = listing + "[" + DecToHex(theData[i]) + "]";
                 }
 
 
@@ -488,26 +479,26 @@ namespace LM3ed
                 // the last byte used rather than the first.
                 if (theData[i] == 0x92)
                 {
-                    flag = true;
+                    has92 = true;
                 }
                 if (theData[i] == 0x93)
                 {
-                    flag2 = true;
+                    has93 = true;
                 }
             }
             // Text is blanked unless the segment holds both 0x92 and 0x93, so starter stores only
             // segments with both.
-            if (!(flag && flag2))
+            if (!(has92 && has93))
             {
-                str = "";
+                text = "";
             }
 
 
             if (hex)
             {
-                return str2;
+                return listing;
             }
-            return str;
+            return text;
         }
 
         /// <summary>
