@@ -73,10 +73,10 @@ Public Class Dictionary
     Private Sub DictList_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles DictList.KeyPress
         If e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Enter) Then
             Dim Index As Integer = DictList.SelectedIndex
-            Dim Half As Integer = Index - DictList.TopIndex
+            Dim VisibleRow As Integer = Index - DictList.TopIndex
             ' Places the edit box over the selected row, taking rows as 13 pixels high: the third
             ' visible row below TopIndex gives Y + 39.
-            ChangeListItem.Top = DictList.Location.Y + (Half * 13)
+            ChangeListItem.Top = DictList.Location.Y + (VisibleRow * 13)
 
             ChangeListItem.Left = DictList.Left + 37
             ChangeListItem.Text = DictListItems(Index)

@@ -299,15 +299,13 @@ Module ModGlobal
     Public Sub ShowPreview(sourceRTB As ScriptRTB, previewbox As TextBox)
         Dim CheckSpecialMode As Integer
         Dim CheckSpecialItems As String = ""
-        Dim FinalString_0 As String
-        Dim ThisByteString As String
+        Dim MarkupText As String
         Dim TheRealString, ThisCharString As String
         Dim StoredSpecial As Boolean
         Dim PausesDots As Boolean
         Dim PausesExcess As Boolean
         Dim PausesUs As Boolean
         Dim CounterI As Integer
-        Dim FinalString As String
         Dim MyArray() As String
         Dim NumberOfStrings As Integer
         Dim StringOne As String
@@ -318,7 +316,6 @@ Module ModGlobal
         Dim Final2 As String
 
         Dim counteris As Integer
-        Dim tempstring As String = ""
         Dim ByteValue As Long
 
         If Dictionary.Visible = False Then Exit Sub
@@ -328,7 +325,6 @@ Module ModGlobal
             CheckSpecialMode = 0
             TheRealString = ""
             ThisCharString = ""
-            ThisByteString = ""
 
             StoredSpecial = False
             PausesDots = False
@@ -338,9 +334,9 @@ Module ModGlobal
 
             ' The first pass parses codes like GetRealLength. Contractions are written as plain
             ' text such as "'v", and dictionary codes are replaced by their entry text.
-            FinalString_0 = sourceRTB.Text
-            For CounterI = 1 To Len(FinalString_0)
-                ThisCharString = Mid$(FinalString_0, CounterI, 1)
+            MarkupText = sourceRTB.Text
+            For CounterI = 1 To Len(MarkupText)
+                ThisCharString = Mid$(MarkupText, CounterI, 1)
                 Select Case ThisCharString
                     Case "&"
                         CheckSpecialMode = 2
@@ -426,7 +422,6 @@ Module ModGlobal
                                                     TheRealString = TheRealString & Hex2Ascii(CheckSpecialItems)
                                                 End If
                                             End If
-APG36:
                                         End If
                                 End Select
                                 CheckSpecialMode = CheckSpecialMode - 1
@@ -761,36 +756,36 @@ APG36:
         If Script.JPreCheck.Checked = False Then
             Exit Sub
         Else
-            Dim FileName_0 As String = Application.StartupPath & "\lm3jk.tbl"
+            Dim TablePath As String = Application.StartupPath & "\lm3jk.tbl"
 
-            Dim sr As New IO.StreamReader(FileName_0)
+            Dim sr As New IO.StreamReader(TablePath)
             ' Read the first line.
-            Dim tmp_String As String = sr.ReadLine
-            Dim CustomArray1(2225) As String
-            Dim CustomArray2(2225) As String
-            Dim CustomTemp(1) As String
+            Dim TableLine As String = sr.ReadLine
+            Dim TableKeys(2225) As String
+            Dim TableTexts(2225) As String
+            Dim KeyAndText(1) As String
             Dim ThisByteString1 As String
             Dim ThisByteString2 As String
-            Dim LastArray As String
-            Dim NextArray As String
+            Dim OneByteHex As String
+            Dim TwoByteHex As String
             Dim counteris As Integer
 
             ' Trimming lets padded lines split the same way as unpadded ones.
-            While tmp_String IsNot Nothing
-                tmp_String = tmp_String.Trim
+            While TableLine IsNot Nothing
+                TableLine = TableLine.Trim
 
                 ' Each line has the form "HEX=text", and the key's numeric value is the slot. Keys
                 ' must lie between 0 and 8B1 hex (2225). A line without "=", or with a larger key,
                 ' throws. A repeated key overwrites the earlier line.
-                CustomTemp = Split(tmp_String, "=")
+                KeyAndText = Split(TableLine, "=")
                 ' The key text is stored for comparison with Ascii2Hex output, so it must be
                 ' written the same way: uppercase, two digits per byte. "0A" matches byte 10, but
                 ' "A" or "0a" never match.
-                CustomArray1(Hex2Dec(CustomTemp(0))) = CustomTemp(0)
-                CustomArray2(Hex2Dec(CustomTemp(0))) = CustomTemp(1)
+                TableKeys(Hex2Dec(KeyAndText(0))) = KeyAndText(0)
+                TableTexts(Hex2Dec(KeyAndText(0))) = KeyAndText(1)
 
                 ' Read the next line.
-                tmp_String = sr.ReadLine
+                TableLine = sr.ReadLine
             End While
             sr.Close()
 
@@ -798,12 +793,11 @@ APG36:
             ThisString = ScriptBlocks(BlockIndex - 1)
             ThisByteString1 = ""
             ThisByteString2 = ""
-            LastArray = ""
-            NextArray = ""
+            OneByteHex = ""
+            TwoByteHex = ""
             ThisByteString = ""
             Dim StoredCharLen1 As Integer = Len(ScriptBlocks(BlockIndex - 1))
             Dim StoredCharPos As Integer
-            Dim CounterI As Integer
 
             For StoredCharPos = 1 To StoredCharLen1
 
@@ -812,8 +806,8 @@ APG36:
                 ' same byte.
                 ThisByteString2 = Mid(ThisString, StoredCharPos, 2)
 
-                LastArray = Ascii2Hex(ThisByteString1)
-                NextArray = Ascii2Hex(ThisByteString2)
+                OneByteHex = Ascii2Hex(ThisByteString1)
+                TwoByteHex = Ascii2Hex(ThisByteString2)
                 counteris = 0
 
                 ' Slots are scanned from 0 upward, and the first slot matching either the
@@ -821,11 +815,11 @@ APG36:
                 ' next byte too. Setting counteris to 2225 ends the loop after the increment. A
                 ' position with no match adds nothing.
                 Do Until counteris > 2225
-                    If LastArray = CustomArray1(counteris) Then
-                        ThisByteString = ThisByteString & CustomArray2(counteris)
+                    If OneByteHex = TableKeys(counteris) Then
+                        ThisByteString = ThisByteString & TableTexts(counteris)
                         counteris = 2225
-                    ElseIf NextArray = CustomArray1(counteris) Then
-                        ThisByteString = ThisByteString & CustomArray2(counteris)
+                    ElseIf TwoByteHex = TableKeys(counteris) Then
+                        ThisByteString = ThisByteString & TableTexts(counteris)
                         StoredCharPos = StoredCharPos + 1
                         counteris = 2225
                     End If
@@ -926,15 +920,13 @@ APG36:
     Sub showpre(sourceRTB As ScriptRTB)
         Dim CheckSpecialMode As Integer
         Dim CheckSpecialItems As String = ""
-        Dim FinalString_0 As String
-        Dim ThisByteString As String
+        Dim MarkupText As String
         Dim TheRealString, ThisCharString As String
         Dim StoredSpecial As Boolean
         Dim PausesDots As Boolean
         Dim PausesExcess As Boolean
         Dim PausesUs As Boolean
         Dim CounterI As Integer
-        Dim FinalString As String
         Dim MyArray() As String
         Dim NumberOfStrings As Integer
         Dim StringOne As String
@@ -944,7 +936,6 @@ APG36:
         Dim StringFive As String
 
         Dim counteris As Integer
-        Dim tempstring As String = ""
         Dim ByteValue As Long
 
         If Dictionary.Visible = False Then Exit Sub
@@ -954,7 +945,6 @@ APG36:
             CheckSpecialMode = 0
             TheRealString = ""
             ThisCharString = ""
-            ThisByteString = ""
 
             StoredSpecial = False
             PausesDots = False
@@ -962,11 +952,11 @@ APG36:
             PausesUs = False
             ByteValue = 0
 
-            FinalString_0 = sourceRTB.Text
+            MarkupText = sourceRTB.Text
 
 
-            For CounterI = 1 To Len(FinalString_0)
-                ThisCharString = Mid$(FinalString_0, CounterI, 1)
+            For CounterI = 1 To Len(MarkupText)
+                ThisCharString = Mid$(MarkupText, CounterI, 1)
                 Select Case ThisCharString
                     Case "&"
                         CheckSpecialMode = 2
@@ -1044,7 +1034,6 @@ APG36:
                                                     TheRealString = TheRealString & Hex2Ascii(CheckSpecialItems)
                                                 End If
                                             End If
-APG36:
                                         End If
                                 End Select
                                 CheckSpecialMode = CheckSpecialMode - 1

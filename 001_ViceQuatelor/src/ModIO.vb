@@ -6,9 +6,9 @@ Module ModIO
     Public Sub SaveDictionary()
         Dim A, Y As Integer
         Dim B As String
-        Dim TestDetector As Boolean
-        Dim IDDetector As Boolean
-        Dim PlusDetector As Boolean
+        Dim haveExcess As Boolean
+        Dim haveUs As Boolean
+        Dim haveDots As Boolean
         Dim ECCount As Integer
 
         B = ""
@@ -38,11 +38,11 @@ Module ModIO
                                 Case "N", "'"
                                     GoTo Finish
                                 Case "."
-                                    PlusDetector = True
+                                    haveDots = True
                                 Case "!"
-                                    TestDetector = True
+                                    haveExcess = True
                                 Case "_"
-                                    IDDetector = True
+                                    haveUs = True
                                 Case Else
                                     ECC = B
                             End Select
@@ -59,17 +59,17 @@ Module ModIO
                                 Case "m" : EC += Hex2Ascii("93")
                                 Case "r" : EC += Hex2Ascii("94")
                                 Case "s" : EC += Hex2Ascii("5F")
-                                Case "." : EC += Hex2Ascii("1C") : PlusDetector = False
-                                Case "!" : EC += Hex2Ascii("1B") : TestDetector = False
+                                Case "." : EC += Hex2Ascii("1C") : haveDots = False
+                                Case "!" : EC += Hex2Ascii("1B") : haveExcess = False
                                 ' "]" emits one code for each flag set by the first escape
                                 ' character, then clears all three flags.
                                 Case "]"
-                                    If PlusDetector = True Then EC += Hex2Ascii("92")
-                                    If TestDetector = True Then EC += Hex2Ascii("1F")
-                                    If IDDetector = True Then EC += Hex2Ascii("8D")
-                                    PlusDetector = False
-                                    TestDetector = False
-                                    IDDetector = False
+                                    If haveDots = True Then EC += Hex2Ascii("92")
+                                    If haveExcess = True Then EC += Hex2Ascii("1F")
+                                    If haveUs = True Then EC += Hex2Ascii("8D")
+                                    haveDots = False
+                                    haveExcess = False
+                                    haveUs = False
 
                                 ' For example, "&41" gives ECC = "4", then "41", which goes to
                                 ' Hex2Ascii.
@@ -235,9 +235,9 @@ Finish:
     Public Sub SaveBlock(ByVal BlockData As String, ByVal BlockLocation As Long, ByVal BlockLength As Integer)
         Dim A As Integer
         Dim B As String = ""
-        Dim TestDetector As Boolean
-        Dim IDDetector As Boolean
-        Dim PlusDetector As Boolean
+        Dim haveExcess As Boolean
+        Dim haveUs As Boolean
+        Dim haveDots As Boolean
         Dim ECCount As Integer
 
         ECCount = 0
@@ -262,11 +262,11 @@ Finish:
                             Case "N", "'"
                                 GoTo Finish
                             Case "."
-                                PlusDetector = True
+                                haveDots = True
                             Case "!"
-                                TestDetector = True
+                                haveExcess = True
                             Case "_"
-                                IDDetector = True
+                                haveUs = True
                             Case Else
                                 ECC = B
                         End Select
@@ -281,15 +281,15 @@ Finish:
                             Case "m" : EC += Hex2Ascii("93")
                             Case "r" : EC += Hex2Ascii("94")
                             Case "s" : EC += Hex2Ascii("5F")
-                            Case "." : EC += Hex2Ascii("1C") : PlusDetector = False
-                            Case "!" : EC += Hex2Ascii("1B") : TestDetector = False
+                            Case "." : EC += Hex2Ascii("1C") : haveDots = False
+                            Case "!" : EC += Hex2Ascii("1B") : haveExcess = False
                             Case "]"
-                                If PlusDetector = True Then EC += Hex2Ascii("92")
-                                If TestDetector = True Then EC += Hex2Ascii("1F")
-                                If IDDetector = True Then EC += Hex2Ascii("8D")
-                                PlusDetector = False
-                                TestDetector = False
-                                IDDetector = False
+                                If haveDots = True Then EC += Hex2Ascii("92")
+                                If haveExcess = True Then EC += Hex2Ascii("1F")
+                                If haveUs = True Then EC += Hex2Ascii("8D")
+                                haveDots = False
+                                haveExcess = False
+                                haveUs = False
                             Case Else
                                 ECC += B
                                 EC += Hex2Ascii(ECC)

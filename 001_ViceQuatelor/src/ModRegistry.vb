@@ -102,7 +102,7 @@ Fail:
         Dim nFileSizeLow As Integer
         Dim dwReserved0 As Integer
         Dim dwReserved1 As Integer
-        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=MAX_PATH), VBFixedString(260)> Dim cFileName() As Char
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=MAX_PATH), VBFixedString(MAX_PATH)> Dim cFileName() As Char
         <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=14), VBFixedString(14)> Dim cAlternate() As Char
     End Structure
 
