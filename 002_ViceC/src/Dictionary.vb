@@ -21,7 +21,7 @@ Public Class Dictionary
 
     Private Sub Dictionary_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim TotalWords As Long, Tmp As String, Filepath As String, BlockGet As String, CharTable As Long
+        Dim TotalWords As Long, Tmp As String, Filepath As String, BlockGet As String, Row As Long
         Dim FileReader As System.IO.StreamReader
         ' AutoSave follows the box, which a new window shows unchecked.
         DictAutoSave = CheckBox2.Checked
@@ -31,7 +31,7 @@ Public Class Dictionary
             Filepath = "Data\dictlist.lcd" ' locating the package
             FileReader = New System.IO.StreamReader(Filepath)
             TotalWords = 0 'Initializing some variables
-            CharTable = 0
+            Row = 0
             BlockGet = "0A"
             Tmp = FileReader.ReadLine
 
@@ -47,10 +47,10 @@ Public Class Dictionary
                 End If
                 ' A blank line gets its list row too, so that row n stays word n.
                 DictList.Items.Add(BlockGet + Dec2Hex(TotalWords) + " - " + Tmp)
-                DictListNames(CharTable) = BlockGet + Dec2Hex(TotalWords) + " - "
-                DictListItems(CharTable) = Tmp
+                DictListNames(Row) = BlockGet + Dec2Hex(TotalWords) + " - "
+                DictListItems(Row) = Tmp
 
-                CharTable = CharTable + 1
+                Row = Row + 1
                 TotalWords = TotalWords + 1
                 Tmp = FileReader.ReadLine
 
@@ -71,13 +71,13 @@ Public Class Dictionary
     End Sub
 
     Private Sub DictList_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles DictList.KeyPress
-        Dim Sel As Integer, MidPointNum As Integer
+        Dim Sel As Integer, VisibleRow As Integer
         If e.KeyChar = Chr(13) Then
             Sel = DictList.SelectedIndex
-            MidPointNum = Sel - DictList.TopIndex
+            VisibleRow = Sel - DictList.TopIndex
             ' Rows are taken as 13 pixels high. For example, selection 7 with TopIndex 3 puts the
             ' box at 29 + 4 * 13 = 81.
-            ChangeListItem.Top = DictList.Location.Y + (13 * MidPointNum)
+            ChangeListItem.Top = DictList.Location.Y + (13 * VisibleRow)
             ChangeListItem.Left = DictList.Left + 37
             ChangeListItem.Text = DictListItems(Sel)
             ChangeListItem.Visible = True
@@ -118,33 +118,33 @@ Public Class Dictionary
     End Sub
 
     Private Sub HexBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HexBut.Click
-        Dim ValueC As Long, HexString As String, HexResult As String, TempString As Integer
+        Dim ValueC As Long, HexString As String, HexResult As String, Pos As Integer
         Dim HexOutput As String = ""
 
         HexString = DictBox.SelectedText
 
         ' Each character becomes "&" plus Dec2Hex of its Asc code. An empty selection inserts
         ' nothing.
-        For TempString = 0 To Len(HexString) - 1
-            ValueC = Asc(Mid(HexString, TempString + 1, 1))
+        For Pos = 0 To Len(HexString) - 1
+            ValueC = Asc(Mid(HexString, Pos + 1, 1))
             HexResult = Dec2Hex(ValueC)
             HexOutput = HexOutput + "&" + HexResult
-        Next TempString
+        Next Pos
 
         DictBox.SelectedText = HexOutput
     End Sub
 
     Private Sub ChangeListItem_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ChangeListItem.KeyPress
-        Dim ValueC As Integer
+        Dim Index As Integer
         If e.KeyChar = Chr(13) Then
-            ValueC = DictList.SelectedIndex
-            DictListItems(ValueC) = ChangeListItem.Text
+            Index = DictList.SelectedIndex
+            DictListItems(Index) = ChangeListItem.Text
             ' The row is removed and reinserted so its new text is drawn. Removing the selected
             ' row clears the selection, so it is set again, which also reloads DictBox.
-            DictList.Items.RemoveAt(ValueC)
-            DictList.Items.Insert(ValueC, DictListNames(ValueC) + DictListItems(ValueC))
+            DictList.Items.RemoveAt(Index)
+            DictList.Items.Insert(Index, DictListNames(Index) + DictListItems(Index))
             ChangeListItem.Visible = False
-            DictList.SelectedIndex = ValueC
+            DictList.SelectedIndex = Index
             DictList.Focus()
             SaveDictionaryItemNames()
         End If

@@ -212,10 +212,7 @@ Module ModGlobal
         Dim TheArray(LengthOfEntry - 1) As String
         Dim ReturnText As String
         Dim I As Integer
-        Dim dummy As Long
         Dim c As String
-        Dim temp As String
-        Dim temp2 As String
         ReturnText = ""
         Specials = 0
 
@@ -253,18 +250,12 @@ Module ModGlobal
                         Case 2
                             ' Asc gives the code-page byte value and Dec2Hex pads it to two
                             ' digits, so byte 5 is written as &05.
-                            temp = Asc(TheArray(I))
-                            dummy = temp
-                            temp = Dec2Hex(dummy)
                             Specials = Specials + 1
-                            ReturnText = ReturnText + "&" + temp
+                            ReturnText = ReturnText + "&" + Dec2Hex(Asc(TheArray(I)))
                             LastValue = LastValue - 1
                         Case 1
-                            temp2 = Asc(TheArray(I))
-                            dummy = temp2
-                            temp2 = Dec2Hex(dummy)
                             Specials = Specials + 1
-                            ReturnText = ReturnText + "&" + temp2
+                            ReturnText = ReturnText + "&" + Dec2Hex(Asc(TheArray(I)))
                             LastValue = LastValue - 1
                         Case 0
                             c = TheArray(I)
@@ -385,7 +376,7 @@ Module ModGlobal
         Dim Special As Boolean
         Dim curchar1, curchar, sa, sh As String
         Dim sc, sd, se As String
-        Dim pausetime As Long
+        Dim EntryIndex As Long
         Dim c As Integer
         Dim Period As Boolean
         Dim Exclamation As Boolean
@@ -398,7 +389,7 @@ Module ModGlobal
         curvalue = ""
         Special = False
 
-        pausetime = 0
+        EntryIndex = 0
         sreal = sourceRTB.Text
 
         For c = 1 To Len(sreal)
@@ -475,23 +466,23 @@ Module ModGlobal
                                     curchar1 = curchar1 + curchar
                                     If Special = True Then
                                         Special = False
-                                        pausetime = pausetime + Hex2Dec(curchar1)
-                                        ' pausetime ends up as the dictionary index. &0A&xx
+                                        EntryIndex = EntryIndex + Hex2Dec(curchar1)
+                                        ' EntryIndex ends up as the dictionary index. &0A&xx
                                         ' selects entry xx and &0B&xx selects entry 256 plus xx,
                                         ' so &0B&05 reads BigArray(261). The two banks together
                                         ' cover BigArray's 512 slots.
-                                        AsciiText = AsciiText + BigArray(pausetime)
+                                        AsciiText = AsciiText + BigArray(EntryIndex)
                                     Else
                                         ' &0A and &0B write nothing themselves. They only set
                                         ' Special, so the next two-digit code is taken as the
                                         ' entry number.
                                         If curchar1 = "0A" Then
                                             Special = True
-                                            pausetime = 0
+                                            EntryIndex = 0
                                         Else
                                             If curchar1 = "0B" Then
                                                 Special = True
-                                                pausetime = 256
+                                                EntryIndex = 256
                                             Else
                                                 ' curchar1 is not cleared after a flag character. An
                                                 ' unrecognised second character then makes it longer
@@ -724,14 +715,11 @@ Module ModGlobal
     ''' 0A and the entry byte 05, for a total of 5.
     ''' </summary>
     Sub GetRealLength()
-        Dim RealValue As Integer
-        Dim ExcframeWork As String
         Dim LastValue As Integer
         Dim TempText As String
         Dim AsciiText As String
         Dim BlockIndexLenCheck As Integer
         Dim disp As String
-        Dim scc As String
         Dim lastvaluemanip As String
         Dim ExclamationL As Boolean
         Dim ParenthesesL As Boolean
@@ -740,7 +728,6 @@ Module ModGlobal
 
         ' BlockIndex is one-based. It must be at least 1, or this index is out of range.
         BlockIndexLenCheck = Len(ScriptBlocks(BlockIndex - 1))
-        ExcframeWork = ""
         LastValue = 0
         disp = ""
         lastvaluemanip = ""
@@ -764,8 +751,7 @@ Module ModGlobal
                     If LastValue <> 0 Then
                         Select Case LastValue
                             Case 2
-                                scc = TempText
-                                Select Case scc
+                                Select Case TempText
                                     'Special Char Codes
                                     Case "N"
                                     Case "'"
@@ -834,7 +820,6 @@ Module ModGlobal
 
         Next
 
-        RealValue = 0
         ' Each character of disp is one byte of the encoded block, so this is the block's encoded
         ' length.
         CurrentBlockLen = Len(disp)
@@ -860,26 +845,26 @@ Module ModGlobal
         If Script.JPreCheck.Checked = False Then
             Exit Sub
         End If
-        Dim TempStringMain As String = Application.StartupPath + "\lm3jk.tbl"
+        Dim TablePath As String = Application.StartupPath + "\lm3jk.tbl"
         Dim objReader As StreamReader
-        objReader = New StreamReader(TempStringMain)
+        objReader = New StreamReader(TablePath)
         Dim sLine As String
-        Dim temparray2() As String
+        Dim KeyAndText() As String
         Dim firsttwo, secondtwo As String
 
 
         sLine = objReader.ReadLine()
         ReDim DTEReals(2225)
         ReDim DTEVals(2225)
-        ReDim temparray2(1)
+        ReDim KeyAndText(1)
 
         Do Until sLine Is Nothing
 
             sLine = sLine.Trim
-            temparray2 = Split(sLine, "=", -1)
+            KeyAndText = Split(sLine, "=", -1)
 
-            DTEReals(Hex2Dec(temparray2(0))) = temparray2(0)
-            DTEVals(Hex2Dec(temparray2(0))) = temparray2(1)
+            DTEReals(Hex2Dec(KeyAndText(0))) = KeyAndText(0)
+            DTEVals(Hex2Dec(KeyAndText(0))) = KeyAndText(1)
 
             sLine = objReader.ReadLine
         Loop
@@ -934,18 +919,18 @@ Module ModGlobal
     ''' </summary>
     Sub SearchDictionary(ByVal SearchStartIndex As Integer, ByVal SearchString As String, ByVal StartNew As Boolean)
 
-        Dim c, c2 As Integer
-        Dim SearchArray As String
+        Dim c, MatchPos As Integer
+        Dim EntryText As String
 
         If StartNew = True Then
             NextPos = 1
         End If
 
         For c = SearchStartIndex To 511
-            SearchArray = BigArrayMod(c)
-            c2 = InStr(NextPos, SearchArray, SearchString)
-            If c2 > 0 Then
-                NextPos = c2 + 1
+            EntryText = BigArrayMod(c)
+            MatchPos = InStr(NextPos, EntryText, SearchString)
+            If MatchPos > 0 Then
+                NextPos = MatchPos + 1
                 Dictionary.DictList.SelectedIndex = c
                 Exit Sub
             End If
@@ -1031,7 +1016,7 @@ Module ModGlobal
         Dim Special As Boolean
         Dim curchar1, curchar, sa, sh As String
         Dim sc, sd, se As String
-        Dim pausetime As Long
+        Dim EntryIndex As Long
         Dim c As Integer
         Dim Period As Boolean
         Dim Exclamation As Boolean
@@ -1044,7 +1029,7 @@ Module ModGlobal
         curvalue = ""
         Special = False
 
-        pausetime = 0
+        EntryIndex = 0
         sreal = sourceRTB.Text
 
         For c = 1 To Len(sreal)
@@ -1115,18 +1100,18 @@ Module ModGlobal
                                     curchar1 = curchar1 + curchar
                                     If Special = True Then
                                         Special = False
-                                        pausetime = pausetime + Hex2Dec(curchar1)
+                                        EntryIndex = EntryIndex + Hex2Dec(curchar1)
                                         ' This uses the same indexing as ShowPreview: &0A&xx reads
                                         ' BigArray(xx) and &0B&xx reads BigArray(256 + xx).
-                                        AsciiText = AsciiText + BigArray(pausetime)
+                                        AsciiText = AsciiText + BigArray(EntryIndex)
                                     Else
                                         If curchar1 = "0A" Then
                                             Special = True
-                                            pausetime = 0
+                                            EntryIndex = 0
                                         Else
                                             If curchar1 = "0B" Then
                                                 Special = True
-                                                pausetime = 256
+                                                EntryIndex = 256
                                             Else
                                                 If Len(curchar1) = 2 Then
                                                     AsciiText = AsciiText + Hex2Ascii(curchar1)

@@ -8,22 +8,22 @@ Module ModIO
         Dim b As Integer
         Dim c As Integer
         Dim y As String 'temp variable
-        Dim KivBann As Integer = 0 'whether in code mode or text mode
+        Dim CodeCount As Integer = 0 'whether in code mode or text mode
         Dim d As String = "" 'contains parameter data
         Dim retstr As String = "" 'temp variable
-        Dim KivBerek As String = "" 'temp variable
+        Dim CodeHex As String = "" 'temp variable
         ' The flags and the code counter are declared outside the entry loop. A flag not closed
         ' with "]", or a code cut off at the end of one entry, carries into the next entry.
         a = 0
         Do
 
             d = ""
-            Dim KivEnd As Integer = Len(BigArrayMod(a))
-            For b = 1 To KivEnd
+            Dim TextLen As Integer = Len(BigArrayMod(a))
+            For b = 1 To TextLen
                 retstr = Mid(BigArrayMod(a), b, 1)
                 Select Case retstr
                     Case "&"
-                        KivBann = 2
+                        CodeCount = 2
                     Case "*"
                         d += "ˆ" 'stores card names in parameter section
                     Case "["
@@ -37,8 +37,8 @@ Module ModIO
                         ' control byte or completes the hex pair. For example, "&1F" emits
                         ' Hex2Ascii("1F"). "*", "[", "}" and "&" are caught above and do not count
                         ' toward the two.
-                        If KivBann <> 0 Then
-                            If KivBann = 2 Then
+                        If CodeCount <> 0 Then
+                            If CodeCount = 2 Then
                                 'form dialogue settings
                                 Select Case retstr
                                     Case "N"
@@ -51,7 +51,7 @@ Module ModIO
                                     Case "_"
                                         _slow = True
                                     Case Else
-                                        KivBerek = retstr
+                                        CodeHex = retstr
                                 End Select
                             Else
                                 'form text hex replacements
@@ -93,11 +93,11 @@ Module ModIO
                                         'end closing slow text control button
                                     Case Else
                                         'We have a letter. Proceed with normal compilation here.
-                                        KivBerek += retstr
-                                        d += Hex2Ascii(KivBerek)
+                                        CodeHex += retstr
+                                        d += Hex2Ascii(CodeHex)
                                 End Select
                             End If
-                            KivBann -= 1
+                            CodeCount -= 1
 
                         Else
 
@@ -233,19 +233,19 @@ Module ModIO
     Public Sub LoadScriptBlocks(ByVal listbox As System.Windows.Forms.ListBox)
         ' A list item must be selected, because SelectedIndex is -1 otherwise and the lookup below
         ' fails.
-        Dim LoadMe As Integer = listbox.SelectedIndex
+        Dim Index As Integer = listbox.SelectedIndex
         Dim BlockString As String = Space(15200)
-        Dim loadme2 As Long = CLng(ScriptLocations(LoadMe))
+        Dim ScriptLoc As Long = CLng(ScriptLocations(Index))
         FileOpen(1, theROM, OpenMode.Binary, OpenAccess.Read)
-        FileGet(1, BlockString, loadme2, False)
+        FileGet(1, BlockString, ScriptLoc, False)
         ' Blocks are split on 0x00 bytes, so the terminators are not part of any block or its
         ' length.
         ScriptBlocks = Split(BlockString, Hex2Ascii("00"))
-        Dim KivEnd As Integer
+        Dim Block As Integer
         ' Lengths are kept for blocks 0 to 130, or to the last block read, and the loop stops early
         ' only when block 0 is empty.
-        For KivEnd = 0 To Math.Min(130, UBound(ScriptBlocks))
-            BlockLen(KivEnd) = Len(ScriptBlocks(KivEnd))
+        For Block = 0 To Math.Min(130, UBound(ScriptBlocks))
+            BlockLen(Block) = Len(ScriptBlocks(Block))
             If BlockLen(0) = 0 Then Exit For
         Next
         FileClose(1)
@@ -257,15 +257,15 @@ Module ModIO
         Dim a As Integer
         Dim retstr As String = "" 'temp variable
         Dim d As String = "" 'contains parameter data
-        Dim KivBerek As String = "" 'temp variable
-        Dim KivBann As Integer = 0 'whether in code mode or text mode
+        Dim CodeHex As String = "" 'temp variable
+        Dim CodeCount As Integer = 0 'whether in code mode or text mode
         d = ""
-        Dim KivEnd As Integer = Len(BlockData)
-        For a = 1 To KivEnd
+        Dim TextLen As Integer = Len(BlockData)
+        For a = 1 To TextLen
             retstr = Mid(BlockData, a, 1)
             Select Case retstr
                 Case "&"
-                    KivBann = 2
+                    CodeCount = 2
                 Case "*"
                     d += "ˆ" 'saves card names in parameter section
                 Case "["
@@ -274,8 +274,8 @@ Module ModIO
                     d += Hex2Ascii("1E") 'saves "+" in Pokéfreak slots in parameter section
                 Case Else
 
-                    If KivBann <> 0 Then
-                        If KivBann = 2 Then
+                    If CodeCount <> 0 Then
+                        If CodeCount = 2 Then
                             'form dialogue settings
                             Select Case retstr
                                 Case "N"
@@ -288,7 +288,7 @@ Module ModIO
                                 Case "_"
                                     _slow = True
                                 Case Else
-                                    KivBerek = retstr
+                                    CodeHex = retstr
                             End Select
                         Else
                             'form text hex replacements
@@ -330,11 +330,11 @@ Module ModIO
                                     'end closing slow text control button
                                 Case Else
                                     'We have a letter. Proceed with normal compilation here.
-                                    KivBerek += retstr
-                                    d += Hex2Ascii(KivBerek)
+                                    CodeHex += retstr
+                                    d += Hex2Ascii(CodeHex)
                             End Select
                         End If
-                        KivBann -= 1
+                        CodeCount -= 1
 
                     Else
 

@@ -65,7 +65,7 @@ Module ModRegistry
         Dim nFileSizeLow As Integer
         Dim dwReserved0 As Integer
         Dim dwReserved1 As Integer
-        <VBFixedString(260), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=260)> Public cFileName() As Char
+        <VBFixedString(MAX_PATH), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=MAX_PATH)> Public cFileName() As Char
         <VBFixedString(14), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=14)> Public cAlternate() As Char
     End Structure
 
@@ -75,7 +75,6 @@ Module ModRegistry
 
 
     Public Function FileExists(ByRef FileName As String) As Boolean
-        Const FILE_ATTRIBUTE_DIRECTORY As Short = &H10
         Dim udtFindFileData As WIN32_FIND_DATA
         Dim lngFileHandle As Integer
 
